@@ -1,0 +1,4 @@
+Imports GARTERO.Extensions
+
+Partial Public Class ErrorDialogView
+End Class

@@ -1,0 +1,7 @@
+Namespace MVVMFramework.Views
+Public Interface IDialogView
+
+  Sub OnClose()
+
+End Interface
+End Namespace

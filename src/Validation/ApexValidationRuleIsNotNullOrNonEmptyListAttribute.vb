@@ -1,0 +1,28 @@
+Namespace Validation
+    ''' <summary>
+    ''' Attribute that yields an IsNotNullOrNonEmptyListApexValidationRule closed over t.
+    ''' </summary>
+    <AttributeUsage(AttributeTargets.Property, AllowMultiple:=True, Inherited:=False)>
+    Public Class ApexValidationRuleIsNotNullOrNonEmptyListAttribute : Inherits ApexValidationRuleAttribute
+        Public Sub New(name As String, group As String, message As String, level As ApexValidationRuleAttributeTypeEnum, validationType As ApexValidationRuleTypeEnum)
+            MyBase.New(name, group, message, level, validationType)
+        End Sub
+
+        Public Sub New(name As String, group As String, message As String)
+            MyBase.New(name, group, message, ApexValidationRuleAttributeTypeEnum.Singleton, ApexValidationRuleTypeEnum.Error)
+        End Sub
+
+        Public Overrides Function ToValidationRule(t As Type, propertyName As String) As ApexValidationRuleBase
+            ' Closed over t by reflection. The rule class needs a public parameterless
+            ' constructor, or this method throws.
+            Dim type1 As Type = GetType(IsNotNullOrNonEmptyListApexValidationRule(Of)).MakeGenericType(t)
+            Dim result As ApexValidationRuleBase = type1.GetConstructor(Type.EmptyTypes).Invoke(Nothing)
+            result.Group = Me.Group
+            result.Message = Me.Message
+            result.Name = Me.Name
+            result.PropertyName = propertyName
+            Return result
+
+        End Function
+    End Class
+End Namespace

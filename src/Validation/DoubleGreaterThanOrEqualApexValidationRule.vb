@@ -1,0 +1,14 @@
+Namespace Validation
+  ''' <summary>
+  ''' Passes when the named Double property is greater than or equal to the given value. Other
+  ''' property types throw.
+  ''' </summary>
+  Public Class DoubleGreaterThanOrEqualApexValidationRule(Of T1)
+    Inherits GreaterThanOrEqualApexValidationRule(Of T1, Double)
+
+    Public Sub New(name As String, group As String, message As String, validationType As ApexValidationRuleTypeEnum, propertyName As String, greaterThanOrEqualValue As Double)
+      MyBase.New(name, group, message, validationType, propertyName, greaterThanOrEqualValue)
+    End Sub
+
+  End Class
+End Namespace

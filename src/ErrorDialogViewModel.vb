@@ -20,7 +20,7 @@ Partial Class ErrorDialogView
 
         ' ErrorImage exists only after InitializeComponent, so this must follow it.
         ' Int32Rect.Empty takes the whole icon at its native size.
-        Me.ErrorImage.Source = Imaging.CreateBitmapSourceFromHIcon(
+        Me.ErrorImage.Source = System.Windows.Interop.Imaging.CreateBitmapSourceFromHIcon(
             System.Drawing.SystemIcons.Error.Handle,
             Int32Rect.Empty,
             BitmapSizeOptions.FromEmptyOptions())

@@ -184,6 +184,7 @@ Namespace Extensions
 			Return sb.ToString()
 		End Function
 
+		<Extension()>
 		Public Function SeparateCamelCase(text As String) As String
 
 			If text Is Nothing Then

@@ -1,5 +1,5 @@
 Imports System.Data.SQLite
-Imports CoreApplicationServices
+Imports GARTERO.CoreApplicationServices
 
 Namespace IO
 

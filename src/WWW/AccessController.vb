@@ -310,7 +310,7 @@ Namespace WWW
                         buffer.AppendLine()
                         buffer.AppendLine(String.Format("Please call our Accounts Management Team on {0} to discuss your options.", MagicStrings.AccountManagementPhoneNumber))
 
-                        CoreApplicationServices.MessageBoxDelegate(buffer.ToString(), CoreApplicationServices.AssemblyProduct, IntPtr.Zero, MessageBoxButtons.OK, MessageBoxIcon.Hand)
+                        CoreApplicationServices.MessageBoxDelegate.Invoke(buffer.ToString(), CoreApplicationServices.AssemblyProduct, IntPtr.Zero, MessageBoxButtons.OK, MessageBoxIcon.Hand)
                     End If
                 End If
             End If
@@ -402,7 +402,7 @@ Namespace WWW
 					message.AppendLine()
                     message.AppendFormat("For assistance call the GARTERO Support Team on {0}.", MagicStrings.SupportPhoneNumber)
 
-                    CoreApplicationServices.MessageBoxDelegate(message.ToString(), CoreApplicationServices.AssemblyProduct, callerHwnd, MessageBoxButtons.OK, MessageBoxIcon.Warning)
+                    CoreApplicationServices.MessageBoxDelegate.Invoke(message.ToString(), CoreApplicationServices.AssemblyProduct, callerHwnd, MessageBoxButtons.OK, MessageBoxIcon.Warning)
                 End If
             End If
 

@@ -28,7 +28,7 @@ Friend Class RequestFactory
         End If
 
         ' Proxy authentication
-        If proxyConfiguration.ProxyType = ProxyType.UseProxyFromWindows Then
+        If proxyConfiguration.ProxyType = ProxyType.UseWindowsProxy Then
             Request.Proxy = WebRequest.DefaultWebProxy
             Request.Credentials = CredentialCache.DefaultCredentials
 

@@ -81,7 +81,7 @@ Public Class WebPoster
 
             ' ContentLength and the headers must be set before GetRequestStream, because
             ' HttpWebRequest rejects changes to them after the stream is opened.
-            Using dataStream As IO.Stream = request.GetRequestStream
+            Using dataStream As System.IO.Stream = request.GetRequestStream
                 dataStream.Write(byteArray, 0, byteArray.Length)
             End Using
 

@@ -413,7 +413,7 @@ Public Class DownloadManager
         For retryCount = 0 To MAX_RETRY_COUNT
             Try
                 Using reader As New FileStream(filename, FileMode.Open)
-                    Using md5 As New Security.Cryptography.MD5CryptoServiceProvider
+                    Using md5 As New System.Security.Cryptography.MD5CryptoServiceProvider
                         Dim result = md5.ComputeHash(reader)
                         computedHash = BitConverter.ToString(result).Replace("-", String.Empty).ToLower
                     End Using

@@ -150,7 +150,7 @@ Public Class BaseView
 
 #Region "View Title"
     Private _title As String
-    Public Property Title As String
+    Public Property Title As String Implements IView.Title
         Get
             Return _title
         End Get

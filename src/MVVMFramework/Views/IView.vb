@@ -6,6 +6,7 @@ Namespace MVVMFramework.Views
 Public Interface IView
 
     Property Title As String
+    ReadOnly Property ViewModel As ViewModel.IViewModel
 
 
     Sub SetFocus()

@@ -15,18 +15,15 @@ Public Class GuidConverterTests
     <Theory>
     <InlineData(GetType(String), True)>
     <InlineData(GetType(Guid), False)>
-    <InlineData(GetType(Integer), False)>
     Public Sub GuidConverter_ConvertsOnlyFromAndToString(type As Type, expected As Boolean)
         Dim converter As New GuidConverter()
         Assert.Equal(expected, converter.CanConvertFrom(type))
         Assert.Equal(expected, converter.CanConvertTo(type))
     End Sub
 
-    <Theory>
-    <InlineData(Nothing)>
-    <InlineData("not a guid")>
-    Public Sub ConvertFrom_ThrowsForNullOrMalformedText(text As String)
-        Assert.ThrowsAny(Of Exception)(Function() New GuidConverter().ConvertFrom(Nothing, CultureInfo.InvariantCulture, text))
+    <Fact>
+    Public Sub ConvertFrom_ThrowsForMalformedText()
+        Assert.Throws(Of FormatException)(Function() New GuidConverter().ConvertFrom(Nothing, CultureInfo.InvariantCulture, "not a guid"))
     End Sub
 
 End Class

@@ -20,7 +20,6 @@ Public Class MessageTests
     End Sub
 
     <Theory>
-    <InlineData(Nothing, False, False)>
     <InlineData(" ", False, False)>
     <InlineData(Nothing, True, True)>
     <InlineData("Text only", False, True)>

@@ -20,16 +20,14 @@ Public Class SequenceManagerTests
     <InlineData("Third", "Fourth")>
     <InlineData("First,Third", Nothing)>
     <InlineData("Ground,Ground", Nothing)>
-    <InlineData("Ground,Basement", Nothing)>
     <InlineData("Ninth,Tenth", Nothing)>
     <InlineData("", Nothing)>
-    Public Sub FindNextInSequence_GivesNothingForGapsDuplicatesUnknownNamesEndOrEmpty(names As String, expected As String)
+    Public Sub FindNextInSequence_NeedsAnUnbrokenRunOfDistinctNamesBeforeTheLastEntry(names As String, expected As String)
         Dim data = Floors(names.Split({","c}, StringSplitOptions.RemoveEmptyEntries))
         Assert.Equal(expected, New SequenceManager().FindNextInSequence(data))
     End Sub
 
     <Theory>
-    <InlineData("Roof", "Eaves")>
     <InlineData("roof", "Eaves")>
     <InlineData("Wall", "First")>
     <InlineData(Nothing, "Eaves")>

@@ -191,8 +191,11 @@ Public Class ViewDescription
         result.ValidationGroup = Me.ValidationGroup
         result.SupressUnloadWhenSwitchingBetweenSameViewName = Me.SupressUnloadWhenSwitchingBetweenSameViewName
 
-        For Each svd As ViewDescription In Me.SecondaryViews
-            result.SecondaryViews.Add(CType(svd.Copy(CType(dataContext, ViewDescription)), SecondaryViewDescription))
+        For Each svd As SecondaryViewDescription In Me.SecondaryViews
+            Dim secondary = DirectCast(svd.MemberwiseClone(), SecondaryViewDescription)
+            secondary.DataContext = dataContext
+            secondary.SecondaryViews = svd.Copy(dataContext).SecondaryViews
+            result.SecondaryViews.Add(secondary)
         Next
 
         Return result

@@ -1,5 +1,6 @@
 ''' <summary>
-''' Combines with the class generated from the XAML, which holds only an empty Grid.
+''' Combines with the class generated from the XAML, whose controls bind to the
+''' ProxyConfigurationViewModel that ShowProxyConfiguration sets as DataContext.
 ''' </summary>
 Public Class ProxyConfigurationDialog
 End Class

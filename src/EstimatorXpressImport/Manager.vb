@@ -735,7 +735,7 @@ Public Class Manager
                             Using updateCommand As New SqlCeCommand("INSERT INTO ChartData (BuildPhase, Duration, StartDay) VALUES (@a, @b, @c)", connection)
                                 updateCommand.Parameters.AddWithValue("@a", item.PhaseName)
                                 updateCommand.Parameters.AddWithValue("@b", (item.EndDate.Date - item.StartDate.Date).Days)
-                                updateCommand.Parameters.AddWithValue("@c", item.StartDate.Date.ToOADate())
+                                updateCommand.Parameters.AddWithValue("@c", (item.StartDate.Date - minExistingStartDate).Days)
                                 updateCommand.ExecuteNonQuery()
                             End Using
                         End If
@@ -754,7 +754,7 @@ Public Class Manager
                             Using buildPhaseCommand As New SqlCeCommand("SELECT MAX(BuildPhaseID) + 1 FROM BuildPhases", connection)
                                 maxBuildPhaseId = buildPhaseCommand.ExecuteScalar()
                             End Using
-                            Using addCommand As New SqlCeCommand("INSERT INTO BuildPhases (BuildPhaseID, BuildPhaseName, BuildPhaseColour, BuildPhaseNameInOutputs, UseQuoteSettingsFromOriginalBuildPhaseName) VALUES (@a, @b, 'Blue', @a, 1)", connection)
+                            Using addCommand As New SqlCeCommand("INSERT INTO BuildPhases (BuildPhaseID, BuildPhaseName, BuildPhaseColour, BuildPhaseNameInOutputs, UseQuoteSettingsFromOriginalBuildPhaseName) VALUES (@a, @b, 'Blue', @b, 1)", connection)
                                 addCommand.Parameters.AddWithValue("@a", maxBuildPhaseId)
                                 addCommand.Parameters.AddWithValue("@b", item.PhaseName)
                                 addCommand.ExecuteNonQuery()

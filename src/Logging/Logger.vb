@@ -72,7 +72,7 @@ Namespace Logging
 
         <DebuggerStepThrough()> _
         Public Sub ShowErrorException(ByVal message As String, ByVal title As String, ByVal ex As Exception) Implements ILogger.ShowErrorException
-            _logger.Error(message, ex, Nothing)
+            _logger.Error(ex, message, Nothing)
             ' The entry is logged before the box appears, so it is recorded even while the box
             ' blocks. IntPtr.Zero gives the box no owner window.
             CoreApplicationServices.MessageBoxDelegate.Invoke(message, title, IntPtr.Zero, MessageBoxButtons.OK, MessageBoxIcon.Hand)

@@ -608,6 +608,8 @@ Public Class RegistrationViewModel
             _view.CloseMe()
             Exit Sub
         End If
+        Dim userInfoSaver As New SaveUserInfo(_accessController)
+        userInfoSaver.SetValue("LicenceExpiry", licenceEnd)
         Me.Cancelled = False
         '// Close dialog.
         _view.CloseMe()

@@ -42,6 +42,9 @@ Friend Class RequestFactory
             proxy.Credentials = New NetworkCredential(proxyConfiguration.Username, proxyConfiguration.Password, proxyConfiguration.Domain)
             proxy.UseDefaultCredentials = False
             Request.Proxy = proxy
+
+        ElseIf proxyConfiguration.ProxyType = ProxyType.UseNoProxy Then
+            Request.Proxy = Nothing
         End If
 
         BuildRequest = Request

@@ -19,7 +19,7 @@ Friend Class SaveUserInfo
     Public Sub SetHashCode(code As String)
 
         Dim bytApp() As Byte = System.Text.Encoding.ASCII.GetBytes(code)
-        Dim bytScope() As Byte = System.Text.Encoding.ASCII.GetBytes("maryhadalittlelambburger?")
+        Dim bytScope() As Byte = System.Text.Encoding.ASCII.GetBytes("HASH_ENTROPY_PLACEHOLDER")
         ' CurrentUser scope means only the same Windows user can unprotect these bytes, and only
         ' with the same entropy bytes, so changing the scope string makes every stored hash code
         ' unreadable.

@@ -18,6 +18,13 @@ Namespace MVVMFramework.Converters
     Public Class IsSpecialFolderToVisibilityConverter
         Inherits IsSpecialFolderConverter(Of Visibility)
 
+        Public Sub New()
+            MyBase.New()
+
+            Me.TrueValue = Visibility.Visible
+            Me.FalseValue = Visibility.Collapsed
+        End Sub
+
     End Class
 
     ''' <summary>
@@ -34,8 +41,7 @@ Namespace MVVMFramework.Converters
 
         ''' <summary>
         ''' Both values start as Default(T), which is Visible for Visibility.
-        ''' IsSpecialFolderToVisibilityConverter therefore returns Visible in both cases unless XAML
-        ''' sets them.
+        ''' IsSpecialFolderToVisibilityConverter sets them to Visible and Collapsed.
         ''' </summary>
         Private _TrueValue As T
         Public Property TrueValue() As T

@@ -254,11 +254,9 @@ Namespace Validation
           End If
         End If
         If IsWarning Then
-          ' These two messages format Value as stored, while the equal-to messages above use
-          ' GetConvertedValue().
-          Return GetErrorResult($"Should the value be less than {Value}?")
+          Return GetErrorResult($"Should the value be less than {GetConvertedValue()}?")
         End If
-        Return GetErrorResult($"Value must be less than {Value}.")
+        Return GetErrorResult($"Value must be less than {GetConvertedValue()}.")
       End If
 
     End Function
@@ -395,9 +393,7 @@ Namespace Validation
               End If
             Case InputValidationRangeTypeEnum.InclusiveMinimumExclusiveMaximum
               If IsMaximumValueAtUpperLimit() Then
-                ' This message formats MinimumValue as stored, while the other range messages use
-                ' GetConvertedMinimumValue().
-                Return GetErrorResult($"Should the value be equal to or greater than {MinimumValue}.")
+                Return GetErrorResult($"Should the value be equal to or greater than {GetConvertedMinimumValue()}.")
               Else
                 Return GetErrorResult($"Should the value be equal to or greater than {GetConvertedMinimumValue()} and less than {GetConvertedMaximumValue()}?")
               End If

@@ -84,6 +84,7 @@ Namespace Validation
           Else
             ' T is probably numeric - let us hope!
             number = CType(value, T)
+            returnval = True
           End If
 
         End If

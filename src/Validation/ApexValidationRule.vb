@@ -56,7 +56,7 @@ Namespace Validation
                     ' An enumerable value is checked item by item, and every item adds its own
                     ' child result.
                     If ctx.[GetType]().GetInterface(GetType(System.Collections.IEnumerable).Name) IsNot Nothing Then
-                        Dim arrayList As IEnumerable(Of Object) = CType(ctx, IEnumerable)
+                        Dim arrayList As IEnumerable(Of Object) = CType(ctx, IEnumerable).Cast(Of Object)()
                         For idx As Integer = 0 To arrayList.Count() - 1
                             ' childRule is typed as Object, so Validate is bound late, at run
                             ' time, against the item's actual type.

@@ -27,7 +27,7 @@ Namespace Validation
                                                               .Message = Me.Message,
                                                               .Name = Me.Name,
                                                               .PropertyName = propertyName,
-                                                              .AllowNulls = Me.AllowNulls}
+                                                              .AllowNulls = Me.AllowNulls, .ValidationType = Me.RuleType}
         End Function
     End Class
 End Namespace

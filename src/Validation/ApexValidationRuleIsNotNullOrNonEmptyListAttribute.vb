@@ -21,6 +21,7 @@ Namespace Validation
             result.Message = Me.Message
             result.Name = Me.Name
             result.PropertyName = propertyName
+            result.ValidationType = Me.RuleType
             Return result
 
         End Function

@@ -188,7 +188,7 @@ Public MustInherit Class BaseValidationService(Of T)
                 Dim validationRule As ApexValidationRuleBase = validationRuleAttribute.ToValidationRule(declaringType, name)
 
                 'Check if this is a parent validation rule
-                If parentFound Then
+                If validationRuleAttribute.AttributeType = ApexValidationRuleAttributeTypeEnum.Parent Then
 
                     'Check if the property type is generic, meaning it implements one or more generics
                     If prop.PropertyType.IsGenericType Then
@@ -206,8 +206,6 @@ Public MustInherit Class BaseValidationService(Of T)
 
                 End If
 
-                ' Once a Parent attribute has been seen on this property, any attribute processed
-                ' after it also gets the child rules.
                 foundRules.Add(validationRule)
             Next
         Next

@@ -65,8 +65,9 @@ Public Module ObjectExtensions
         Dim obj As Object = dataContext
         Dim result As Object = Nothing
 
-        For Each piece In pieces
-            If pieces.IndexOf(piece) = pieces.Count - 1 Then
+        For i As Integer = 0 To pieces.Count - 1
+            Dim piece As String = pieces(i)
+            If i = pieces.Count - 1 Then
                 Dim propertyValue = obj.GetType().GetProperty(piece)
 
                 If propertyValue Is Nothing Then

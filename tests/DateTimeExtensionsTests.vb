@@ -11,11 +11,11 @@ Public Class DateTimeExtensionsTests
     End Sub
 
     <Theory>
-    <InlineData(DayOfWeek.Saturday, 6)>
-    <InlineData(DayOfWeek.Monday, 8)>
-    <InlineData(DayOfWeek.Sunday, 7)>
-    Public Sub NearestDayOfTheWeek_NeverGoesBack(target As DayOfWeek, expectedDay As Integer)
-        Assert.Equal(New DateTime(2024, 1, expectedDay), New DateTime(2024, 1, 6).NearestDayOfTheWeek(target))
+    <InlineData(6, DayOfWeek.Saturday, 6)>
+    <InlineData(3, DayOfWeek.Friday, 5)>
+    <InlineData(6, DayOfWeek.Sunday, 7)>
+    Public Sub NearestDayOfTheWeek_NeverGoesBack(startDay As Integer, target As DayOfWeek, expectedDay As Integer)
+        Assert.Equal(New DateTime(2024, 1, expectedDay), New DateTime(2024, 1, startDay).NearestDayOfTheWeek(target))
     End Sub
 
     <Theory>

@@ -115,13 +115,13 @@ Public Class Compression
         Using sourceStream As New FileStream(sourceFilename, FileMode.Open, FileAccess.Read)
             Using decompressedStream As New GZipStream(sourceStream, CompressionMode.Decompress)
                 Dim buffer(4095) As Byte
+                Dim utf8 As Decoder = Encoding.UTF8.GetDecoder()
+                Dim chars(Encoding.UTF8.GetMaxCharCount(buffer.Length)) As Char
                 Dim num As Integer = decompressedStream.Read(buffer, 0, buffer.Length)
                 Do While (num <> 0)
                     '' Read the bytes, just in case.
 
-                    For i As Integer = 0 To num - 1
-                        strBuilder.Append(Char.ConvertFromUtf32(buffer(i)))
-                    Next
+                    strBuilder.Append(chars, 0, utf8.GetChars(buffer, 0, num, chars, 0))
                     num = decompressedStream.Read(buffer, 0, buffer.Length)
                 Loop
                 ' The trailing newline is whitespace after the root element, which LoadXml

@@ -59,6 +59,7 @@ Public Class Version
     Public Function IsEqual(compareTo As Version) As Boolean
         If Major <> compareTo.Major Then Return False
         If Minor <> compareTo.Minor Then Return False
+        If Build <> compareTo.Build Then Return False
         If Revision <> compareTo.Revision Then Return False
 
         If DownloadUrl <> compareTo.DownloadUrl Then Return False

@@ -10,6 +10,7 @@ Public Enum FloorSpecTypeEnum
     Slab '- slab (Eg: floor construction: wood)
     Suspended '- suspended (Eg. floor construction: concrete)
     BeamBlock 'Beam & Block
+    None
 End Enum
 
 End Namespace

@@ -220,7 +220,6 @@ Namespace CAD.Joists
 
               Dim endJoist As New Joist(JoistTypeEnum.End, line2, line2.ToTranslate(line1Translate2))
               For bIndex = 0 To joistLines.Count - 1
-                If bIndex <> joistSegment Then
                   Dim tObj = joistLines(bIndex)
                   If line1.IsParallel(line2, 0.001) AndAlso endJoist.Poly.DoesPolyIntersect(tObj.Poly, 0.0001) Then
                     ' Perpendicular gap between the end joist's start centre and the overlapping
@@ -247,7 +246,6 @@ Namespace CAD.Joists
                     End If
                   End If
 
-                End If
               Next
               If endJoist IsNot Nothing Then
                 joistLines.Add(endJoist)

@@ -52,9 +52,9 @@ Public Class PlaneSolver
 
                     If face.SolvedFace IsNot Nothing Then
                         ' Against an already solved face, only the parts of the intersection
-                        ' outside its outline are kept. linesForResolver is reused as the output
+                        ' within its outline are kept. linesForResolver is reused as the output
                         ' buffer, so it is cleared after each segment.
-                        TrimLines.TrimLine(face.SolvedFace.GetPoly, startPoint.ToPoint2D, endPoint.ToPoint2D, TrimLines.TrimModeEnum.Exclude, linesForResolver, 1.0E-05)
+                        TrimLines.TrimLine(face.SolvedFace.GetPoly, startPoint.ToPoint2D, endPoint.ToPoint2D, TrimLines.TrimModeEnum.Inside, linesForResolver, 1.0E-05)
                         For Each trimmedLine In linesForResolver
                             lineSet.Add(0, trimmedLine, ExternalSideEnum.Inside, ValidSidesEnum.Both)
                         Next
@@ -186,9 +186,9 @@ Public Class PlaneSolver
 
         For Each roofLine In roofLines
 
-            ' Only Normal lines get a plane, but every roof line still goes into the outline and
+            ' Only Eaves lines get a plane, but every roof line still goes into the outline and
             ' the seed points.
-            If roofLine.RoofLineType <> RoofLineTypeEnum.Normal Then
+            If roofLine.RoofLineType <> RoofLineTypeEnum.Eaves Then
                 Continue For
             End If
 

@@ -234,11 +234,12 @@ Public Class CoreApplicationServices
 
     ''' <summary>
     ''' Reads each proxy setting from the access controller's meta values. A Nothing value leaves
-    ''' that property at its default.
+    ''' that property at its default. With no access controller every property keeps its default,
+    ''' the Windows proxy, so requests can still be built.
     ''' </summary>
     Friend Shared Function GetProxyConfiguration() As ProxyConfiguration
 
-        If _accessController Is Nothing Then Return Nothing
+        If _accessController Is Nothing Then Return New ProxyConfiguration
 
         Dim configuration = New ProxyConfiguration
 

@@ -55,7 +55,7 @@ Public Class WebPoster
         _ErrorDescription = ""
 
         Try
-            request = RequestFactory.BuildRequest(If(CoreApplicationServices.GetProxyConfiguration, New ProxyConfiguration), _url, "POST")
+            request = RequestFactory.BuildRequest(CoreApplicationServices.GetProxyconfiguration, _url, "POST")
             request.AllowAutoRedirect = True
             request.KeepAlive = False
 

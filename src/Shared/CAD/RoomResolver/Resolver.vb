@@ -137,8 +137,9 @@ Namespace [Shared].CAD.RoomResolver
 
         Friend Sub New(region As Poly, tol As Double)
             Me.Region = region
-            For Each l In region.Lines
-                Dim prev As Line = region.Lines((region.Lines.IndexOf(l) + region.SegmentCount - 1) Mod region.SegmentCount)
+            For i As Integer = 0 To region.SegmentCount - 1
+                Dim l As Line = region.Lines(i)
+                Dim prev As Line = region.Lines((i + region.SegmentCount - 1) Mod region.SegmentCount)
                 If Functions.DistanceToSegment(l.Start, prev.Start, l.End) > tol Then _pts.Add(l.Start)
             Next
             Lines = New Poly(_pts.ToArray()).Lines

@@ -56,7 +56,6 @@ Namespace Microsoft.Practices.Prism.Commands
         End Sub
 
         Public Sub New(executeMethod As Action(Of T), canExecuteMethod As Func(Of T, Boolean))
-            If executeMethod Is Nothing OrElse canExecuteMethod Is Nothing Then Throw New ArgumentNullException(NameOf(executeMethod))
             _executeMethod = executeMethod
             _canExecuteMethod = canExecuteMethod
         End Sub
@@ -102,10 +101,6 @@ Namespace Microsoft.Practices.Prism.Commands
         Public Overloads Sub Execute()
             MyBase.Execute(Nothing)
         End Sub
-
-        Public Overloads Function CanExecute() As Boolean
-            Return MyBase.CanExecute(Nothing)
-        End Function
 
     End Class
 

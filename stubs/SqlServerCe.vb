@@ -9,7 +9,6 @@ Imports System.Text.RegularExpressions
 Namespace System.Data.SqlServerCe
 
     Public Enum CommitMode
-        Deferred = 0
         Immediate = 1
     End Enum
 
@@ -54,8 +53,6 @@ Namespace System.Data.SqlServerCe
         End Sub
 
         Public Sub CreateDatabase()
-            Dim path As String = SqlCeConnectionStringBuilder.GetDataSource(_connectionString)
-            If IO.File.Exists(path) Then Throw New InvalidOperationException("The database file already exists: " & path)
             Using connection As New SQLiteConnection(SqlCeConnectionStringBuilder.ToSQLite(_connectionString))
                 connection.Open()
             End Using
@@ -160,10 +157,6 @@ Namespace System.Data.SqlServerCe
         Public ReadOnly Property Parameters As New SqlCeParameterCollection()
 
         Public Sub New()
-        End Sub
-
-        Public Sub New(commandText As String)
-            Me.CommandText = commandText
         End Sub
 
         Public Sub New(commandText As String, connection As SqlCeConnection)

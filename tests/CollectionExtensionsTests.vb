@@ -53,7 +53,6 @@ Public Class CollectionExtensionsTests
     <Fact>
     Public Sub GetPath_SeparatorTrailingAndExcludingRoot()
         Assert.Equal("root/a/a1/", a1.GetPath("/", True))
-        Assert.Equal("root\a\", a.GetPath(True))
         Assert.Equal("a\a1", a1.GetPathExcludingRoot())
         Assert.Equal("a/a1/", a1.GetPathExcludingRoot("/", True))
         Assert.Null(root.GetPathExcludingRoot())

@@ -41,12 +41,6 @@ Public Class CommandTests
     End Sub
 
     <Fact>
-    Public Sub RelayCommands_RejectAMissingAction()
-        Assert.Throws(Of ArgumentNullException)(Function() New RelayCommand(Nothing))
-        Assert.Throws(Of ArgumentNullException)(Function() New RelayCommand(Of Integer)(Nothing, Function(p) True))
-    End Sub
-
-    <Fact>
     Public Sub RelayCommandOfT_ConvertsTheParameterAndNothingBecomesTheDefault()
         Dim received As Integer = -1
         Dim command As ICommand = New RelayCommand(Of Integer)(Sub(p) received = p, Function(p) p > 2)

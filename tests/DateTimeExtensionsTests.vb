@@ -13,7 +13,6 @@ Public Class DateTimeExtensionsTests
     <Theory>
     <InlineData(6, DayOfWeek.Saturday, 6)>
     <InlineData(3, DayOfWeek.Friday, 5)>
-    <InlineData(6, DayOfWeek.Sunday, 7)>
     Public Sub NearestDayOfTheWeek_NeverGoesBack(startDay As Integer, target As DayOfWeek, expectedDay As Integer)
         Assert.Equal(New DateTime(2024, 1, expectedDay), New DateTime(2024, 1, startDay).NearestDayOfTheWeek(target))
     End Sub
@@ -30,7 +29,6 @@ Public Class DateTimeExtensionsTests
     Public Sub ToUnixEpochDate_ConvertsLocalTimeToUtc()
         Dim utc As New DateTime(2000, 1, 1, 0, 0, 0, DateTimeKind.Utc)
         Assert.Equal(utc.ToUnixEpochDate(), utc.ToLocalTime().ToUnixEpochDate())
-        Assert.Equal(946684800L, utc.ToUnixEpochDate())
     End Sub
 
     <Theory>

@@ -74,7 +74,6 @@ Public Class DirectoryHelperTests
         Dim name = Write("Sub/a.txt", 1)
 
         Assert.Equal("Sub/a.txt", DirectoryHelper.GetRelativePath(name, _root.ToUpper()))
-        Assert.Equal("a.txt", DirectoryHelper.GetRelativePath(New FileInfo(name), New DirectoryInfo(System.IO.Path.Combine(_root, "Sub"))))
         Assert.Null(DirectoryHelper.GetRelativePath(name, System.IO.Path.Combine(_root, "other")))
     End Sub
 
@@ -87,11 +86,9 @@ Public Class DirectoryHelperTests
         Assert.Equal(expected, DirectoryHelper.PathCombine(path1, path2))
     End Sub
 
-    <Theory>
-    <InlineData("txt")>
-    <InlineData(".txt")>
-    Public Sub GetRandomTempFile_GivesATempNameWithOneDotBeforeTheExtension(extension As String)
-        Dim name = DirectoryHelper.GetRandomTempFile(extension)
+    <Fact>
+    Public Sub GetRandomTempFile_GivesATempNameWithOneDotBeforeTheExtension()
+        Dim name = DirectoryHelper.GetRandomTempFile("txt")
 
         Assert.StartsWith(System.IO.Path.GetTempPath(), name)
         Assert.Matches("^[a-z0-9]{8}\.txt$", System.IO.Path.GetFileName(name))

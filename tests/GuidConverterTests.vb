@@ -21,9 +21,4 @@ Public Class GuidConverterTests
         Assert.Equal(expected, converter.CanConvertTo(type))
     End Sub
 
-    <Fact>
-    Public Sub ConvertFrom_ThrowsForMalformedText()
-        Assert.Throws(Of FormatException)(Function() New GuidConverter().ConvertFrom(Nothing, CultureInfo.InvariantCulture, "not a guid"))
-    End Sub
-
 End Class

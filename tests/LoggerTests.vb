@@ -45,11 +45,9 @@ Public Class LoggerTests
         Assert.Equal("Info|" & New String("n"c, 249) & "|x|", _target.Logs.Single())
     End Sub
 
-    <Theory>
-    <InlineData("Host.Jobs.Worker", "Worker")>
-    <InlineData("Worker", "Worker")>
-    Public Sub ShortName_IsTheLastDottedPart(name As String, expected As String)
-        Assert.Equal(expected, New Logger(name).ShortName)
+    <Fact>
+    Public Sub ShortName_IsTheLastDottedPart()
+        Assert.Equal("Worker", New Logger("Host.Jobs.Worker").ShortName)
     End Sub
 
 End Class

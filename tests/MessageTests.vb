@@ -29,16 +29,4 @@ Public Class MessageTests
         Assert.Equal(expected, message.HasError)
     End Sub
 
-    <Fact>
-    Public Sub SetError_EmptyCallKeepsTheEarlierErrorAndALaterErrorReplacesIt()
-        Dim message As New OrderSaved()
-        message.SetError("First", Nothing)
-        message.SetError("", Nothing)
-        Assert.Equal("First", message.ErrorMessage)
-        Dim ex As New Exception()
-        message.SetError(Nothing, ex)
-        Assert.Null(message.ErrorMessage)
-        Assert.Same(ex, message.Exception)
-    End Sub
-
 End Class

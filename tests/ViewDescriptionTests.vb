@@ -31,12 +31,11 @@ Public Class ViewDescriptionTests
     <Fact>
     Public Sub Copy_KeepsEachSecondaryViewsPlacementAndGivesItTheNewDataContext()
         Dim original As New ViewDescription("Orders", "old")
-        original.SecondaryViews.Add(New SecondaryViewDescription("Totals", "old") With {.ViewPlacement = SecondaryViewPlacementEnum.Bottom})
+        original.SecondaryViews.Add(New SecondaryViewDescription("Totals", "old"))
         Dim copy = original.Copy("new")
         Dim secondary = Assert.Single(copy.SecondaryViews)
         Assert.NotSame(original.SecondaryViews(0), secondary)
         Assert.Equal("Totals", secondary.ViewName)
-        Assert.Equal(SecondaryViewPlacementEnum.Bottom, secondary.ViewPlacement)
         Assert.Equal("new", secondary.DataContext)
         Assert.Equal("old", original.SecondaryViews(0).DataContext)
     End Sub

@@ -27,7 +27,8 @@ Namespace Validation
                                                               .Message = Me.Message,
                                                               .Name = Me.Name,
                                                               .PropertyName = propertyName,
-                                                              .AllowNulls = Me.AllowNulls, .ValidationType = Me.RuleType}
+                                                              .AllowNulls = Me.AllowNulls,
+                                                              .ValidationType = Me.RuleType}
         End Function
     End Class
 End Namespace

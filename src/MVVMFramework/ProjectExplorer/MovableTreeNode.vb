@@ -110,8 +110,8 @@ Namespace MVVMFramework.ProjectExplorer
 
         Private Sub TreeModifiedEventHandler(ByVal e As TreeModifiedEvent(Of T))
             ' Tag must hold this node's T item. Its current Children are the source for the
-            ' rebuilt child list.
-            If Me.Id = e.ChildItem.Id Then
+            ' rebuilt child list. Only the parent of the child item reacts.
+            If e.ChildItem.Parent.Id = Me.Id Then
                 Dim sw = Stopwatch.StartNew
 
                 ' Old child nodes are unsubscribed and disposed before new ones exist, so no stale

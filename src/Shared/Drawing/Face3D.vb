@@ -30,15 +30,15 @@ Namespace [Shared].Drawing
             Dim a As Double = other.A / other.C - Plane.A / Plane.C
             Dim b As Double = other.B / other.C - Plane.B / Plane.C
             Dim c As Double = Plane.D / Plane.C - other.D / other.C
-            Dim n As Double = System.Math.Sqrt(a * a + b * b)
+            Dim n As Double = Math.Sqrt(a * a + b * b)
             If n < 0.000000001 Then Return result
             Dim f = Function(p As Point2D) (a * p.X + b * p.Y + c) / n
             Dim cuts As New List(Of Point2D)
             For Each l In GetPoly().Lines
                 Dim fs As Double = f(l.Start), fe As Double = f(l.End)
-                If System.Math.Abs(fs) < 0.000000001 Then
+                If Math.Abs(fs) < 0.000000001 Then
                     cuts.Add(l.Start)
-                ElseIf System.Math.Sign(fs) = -System.Math.Sign(fe) Then
+                ElseIf Math.Sign(fs) = -Math.Sign(fe) Then
                     Dim t As Double = fs / (fs - fe)
                     cuts.Add(l.Start.ToTranslateXY((l.End.X - l.Start.X) * t, (l.End.Y - l.Start.Y) * t))
                 End If

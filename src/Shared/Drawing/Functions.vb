@@ -14,7 +14,7 @@ Namespace [Shared].Drawing
             Dim d As Vec2 = b1.GetVectorTo(b2)
             Dim t1 As Double = Dot(b1.GetVectorTo(a1), d) / lenB
             Dim t2 As Double = Dot(b1.GetVectorTo(a2), d) / lenB
-            Return System.Math.Max(0, System.Math.Min(System.Math.Max(t1, t2), lenB) - System.Math.Max(System.Math.Min(t1, t2), 0))
+            Return Math.Max(0, Math.Min(Math.Max(t1, t2), lenB) - Math.Max(Math.Min(t1, t2), 0))
         End Function
 
         ''' <summary>
@@ -37,7 +37,7 @@ Namespace [Shared].Drawing
         Friend Shared Function DistanceToSegment(p As Point2D, s As Point2D, e As Point2D) As Double
             Dim d As Vec2 = s.GetVectorTo(e)
             Dim len2 As Double = Dot(d, d)
-            Dim t As Double = If(len2 = 0, 0, System.Math.Max(0, System.Math.Min(1, Dot(s.GetVectorTo(p), d) / len2)))
+            Dim t As Double = If(len2 = 0, 0, Math.Max(0, Math.Min(1, Dot(s.GetVectorTo(p), d) / len2)))
             Return p.Distance(s.ToTranslateXY(d.X * t, d.Y * t))
         End Function
 

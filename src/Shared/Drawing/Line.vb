@@ -54,18 +54,18 @@ Namespace [Shared].Drawing
         ''' True when the line's direction is within tol (as a sine) of horizontal.
         ''' </summary>
         Public Function IsHorizontal(tol As Double) As Boolean
-            Return System.Math.Abs(GetVector().ToSetMagnitude(1.0).Y) <= tol
+            Return Math.Abs(GetVector().ToSetMagnitude(1.0).Y) <= tol
         End Function
 
         Public Function IsVertical(tol As Double) As Boolean
-            Return System.Math.Abs(GetVector().ToSetMagnitude(1.0).X) <= tol
+            Return Math.Abs(GetVector().ToSetMagnitude(1.0).X) <= tol
         End Function
 
         ''' <summary>
         ''' True when the directions agree, either way round, to within tol (as a sine).
         ''' </summary>
         Public Function IsParallel(other As Line, tol As Double) As Boolean
-            Return System.Math.Abs(Functions.Cross(GetVector().ToSetMagnitude(1.0), other.GetVector().ToSetMagnitude(1.0))) <= tol
+            Return Math.Abs(Functions.Cross(GetVector().ToSetMagnitude(1.0), other.GetVector().ToSetMagnitude(1.0))) <= tol
         End Function
 
         Public Function ToTranslate(v As Vec2) As Line

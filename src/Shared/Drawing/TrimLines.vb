@@ -5,12 +5,10 @@ Namespace [Shared].Drawing
     Public NotInheritable Class TrimLines
 
         ''' <summary>
-        ''' Inside keeps the pieces within the outline; Exclude keeps the pieces outside it. Pieces
-        ''' that run along the outline's edges are kept by both.
+        ''' Inside keeps the pieces within the outline, and the pieces that run along its edges.
         ''' </summary>
         Public Enum TrimModeEnum
             Inside
-            Exclude
         End Enum
 
         ''' <summary>

@@ -38,7 +38,7 @@ Namespace [Shared].Drawing
 
         Public ReadOnly Property Length As Double
             Get
-                Return System.Math.Sqrt(X * X + Y * Y)
+                Return Math.Sqrt(X * X + Y * Y)
             End Get
         End Property
 
@@ -62,7 +62,7 @@ Namespace [Shared].Drawing
 
         Public ReadOnly Property IsHorizontal As Boolean
             Get
-                Return System.Math.Abs(Y) <= 0.000000001 * Length
+                Return Math.Abs(Y) <= 0.000000001 * Length
             End Get
         End Property
 

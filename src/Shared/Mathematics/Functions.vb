@@ -7,7 +7,7 @@ Namespace [Shared].Mathematics
         ''' <summary>
         ''' Multiply degrees by this to get radians.
         ''' </summary>
-        Public Const DegsToRad As Double = System.Math.PI / 180.0
+        Public Const DegsToRad As Double = Math.PI / 180.0
 
     End Class
 End Namespace

@@ -4,7 +4,8 @@ Imports GARTERO.Messaging
 Namespace MVVMFramework.ProjectExplorer.Messaging
 
     ''' <summary>
-    ''' Matched against a node's own Id. That node rebuilds all of its children from its Tag.
+    ''' Matched against the Id of the child item's parent. That node rebuilds all of its
+    ''' children from its Tag.
     ''' </summary>
     Public Class TreeModifiedEvent(Of T As IHierarchy(Of T))
         Inherits MessageExt

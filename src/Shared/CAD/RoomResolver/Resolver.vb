@@ -95,7 +95,7 @@ Namespace [Shared].CAD.RoomResolver
             Dim around As New List(Of List(Of Integer))
             For i As Integer = 0 To pts.Count - 1
                 Dim p As Point2D = pts(i)
-                around.Add(links(i).OrderBy(Function(j) System.Math.Atan2(pts(j).Y - p.Y, pts(j).X - p.X)).ToList())
+                around.Add(links(i).OrderBy(Function(j) Math.Atan2(pts(j).Y - p.Y, pts(j).X - p.X)).ToList())
             Next
 
             ' Walk each region keeping it on the left: at each point turn onto the neighbour just

@@ -25,7 +25,7 @@ Namespace [Shared].Drawing
                 Dim p1 As Point2D = a.ToTranslateXY(d.X * ts(i), d.Y * ts(i))
                 Dim mid As Point2D = (p0 + p1) / 2
                 Dim onEdge As Boolean = poly.Lines.Any(Function(l) Functions.DistanceToSegment(mid, l.Start, l.End) <= tol)
-                Dim keep As Boolean = onEdge OrElse (poly.IsPointInside(mid) = (mode = TrimModeEnum.Inside))
+                Dim keep As Boolean = onEdge OrElse poly.IsPointInside(mid)
                 If Not keep Then
                     current = Nothing
                 ElseIf current IsNot Nothing AndAlso current.End.ApproxEqual(p0, tol) Then

@@ -102,6 +102,7 @@ Public Class ApexValidationTests
         Assert.Equal(1, result.WarningCount)
         Assert.Equal(3, result.TotalValidationRules)
         Assert.Equal(ApexValidationRuleResultEnum.Successful, result.Result)
+        Assert.Empty(parent.Validate(New Order With {.Lines = Nothing}).ChildResults)
     End Sub
 
     <Fact>

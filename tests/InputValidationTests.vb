@@ -110,7 +110,7 @@ Public Class InputValidationTests
     <InlineData("min", "abc", True)>
     <InlineData("max", "  abc  ", True)>
     <InlineData("max", "abcd", False)>
-    <InlineData("max", " ", False)>
+    <InlineData("max", " ", True)>
     <InlineData("file", "a/b", False)>
     <InlineData("file", "a.txt", True)>
     <InlineData("file", Nothing, True)>

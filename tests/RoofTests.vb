@@ -33,6 +33,15 @@ Public Class RoofTests
         Return Sorted(faces.Select(Function(f) String.Join(" ", f.Points.Select(Function(p) $"{CLng(p.X)},{CLng(p.Y)},{CLng(p.Z)}"))))
     End Function
 
+    <Fact>
+    Public Sub SolveRoof_ARoofLineGivenTwice_StillSolvesTheOtherFaces()
+        Dim poly As New Poly({New Point2D(0, 0), New Point2D(0, 6000), New Point2D(10000, 6000), New Point2D(10000, 0)})
+        Dim lines As List(Of IRoofLine) = poly.Lines.Select(Function(l) CType(New RoofLine(l.Start, l.End, RoofLineTypeEnum.Eaves, Nothing), IRoofLine)).ToList()
+        lines.Add(New RoofLine(lines(0).Start, lines(0).End, RoofLineTypeEnum.Eaves, Nothing))
+        Dim faces = PlaneSolver.SolveRoof(lines, poly.GetExtents(), 30, 600)
+        Assert.Equal(4, faces.Count)
+    End Sub
+
     Private Shared Function Sorted(faces As IEnumerable(Of String)) As String()
         Return faces.Select(Function(f) String.Join(" ", f.Split(" "c).OrderBy(Function(c) c, StringComparer.Ordinal))).OrderBy(Function(f) f, StringComparer.Ordinal).ToArray()
     End Function

@@ -433,7 +433,7 @@ Public Class Manager
         '' Quote tax settings have been saved as an XML document
         Dim quoteSettings As String = Nothing
         '' Only get the latest. Row not in order but ID is identity so is unique and adds in order
-        Using quoteTaxSettingsCommand As New SqlCeCommand("SELECT TOP 1 ID, Settings FROM Quotes WHERE Target = 0;", connection)
+        Using quoteTaxSettingsCommand As New SqlCeCommand("SELECT TOP 1 ID, Settings FROM Quotes WHERE Target = 0 ORDER BY ID DESC;", connection)
             Using reader = quoteTaxSettingsCommand.ExecuteReader()
                 ' TOP 1 yields at most one row, so this loop runs once at most.
                 While reader.Read()
@@ -703,7 +703,7 @@ Public Class Manager
                 ' base. When data starts on or after the existing base, nothing shifts and the
                 ' existing base is kept.
                 If minExistingStartDate > minAllStartDates Then
-                    startDayAdjustment = (minExistingStartDate - minAllStartDates).Days
+                    startDayAdjustment = (minExistingStartDate - minAllStartDates.Date).Days
                     '' We need to shift everything down
                     '' So all need to have an updated start day with the value 
                     Using command As New SqlCeCommand("UPDATE ChartData SET StartDay = StartDay + @a WHERE Duration > 0", connection)
@@ -917,7 +917,7 @@ Public Class Manager
             End If
             Return True
         Catch ex As Exception
-            _logger.ErrorException($"DeleteTempFile: {tempFilePath}", ex)
+            _logger?.ErrorException($"DeleteTempFile: {tempFilePath}", ex)
         End Try
 
         Return False
@@ -941,7 +941,7 @@ Public Class Manager
                 End If
             End Using
         Catch ex As Exception
-            _logger.ErrorException($"ExtractEstimateSettingsDatabase: {exJobFile}", ex)
+            _logger?.ErrorException($"ExtractEstimateSettingsDatabase: {exJobFile}", ex)
         End Try
 
         Return False

@@ -49,6 +49,8 @@ Namespace Validation
 
                     'Retrieve value
                     ctx = pi.GetValue(dataContext, Nothing)
+                    ' A property that holds no value has nothing for the child rules to check.
+                    If ctx Is Nothing Then Return finalResult
                 End If
 
                 For Each childRule As Object In Me.ChildRules

@@ -8,8 +8,8 @@ Namespace Validation
         Inherits InputValidationRule
 
         ''' <summary>
-        ''' With the default of 0 every value fails, because any text that is not blank has at least
-        ''' one character.
+        ''' With the default of 0 only blank text passes, because any other text has at least one
+        ''' character.
         ''' </summary>
         Public Property MaximumLength As Integer = 0
 
@@ -34,10 +34,9 @@ Namespace Validation
         ''' <returns>InputValidationResult</returns>
         Public Overrides Function Validate(value As Object) As InputValidationResult
             Dim stringValue = TryCast(value, String)
-            ' Nothing, empty text, whitespace-only text and values that are not strings all fail,
-            ' even though they are short. Length is counted after trimming, so "  abc  " counts as
-            ' 3 and passes a maximum of 3.
-            If (Not String.IsNullOrWhiteSpace(stringValue) AndAlso stringValue.Trim().Length <= Me.MaximumLength) Then
+            ' Nothing and values that are not strings fail. Empty and whitespace-only text pass.
+            ' Length is counted after trimming, so "  abc  " counts as 3 and passes a maximum of 3.
+            If (stringValue IsNot Nothing AndAlso stringValue.Trim().Length <= Me.MaximumLength) Then
                 Return New InputValidationSuccessfulResult()
             ElseIf (Me.IsWarning) Then
                 Return GetErrorResult($"Should the text have a maximum length of {Me.MaximumLength}, excluding leading and trailing whitespace?")

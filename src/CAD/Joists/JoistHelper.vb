@@ -470,6 +470,7 @@ Namespace CAD.Joists
 
         joist1.JoistCentrePointStart = joist2.JoistCentrePointStart.ToTranslate(eitherSideVec2)
         joist1.JoistCentrePointEnd = joist2.JoistCentrePointEnd.ToTranslate(eitherSideVec2)
+        joist1.CentreLine = New Line(joist1.JoistCentrePointStart, joist1.JoistCentrePointEnd)
         joist1.Line1 = joist2.Line1.ToTranslate(eitherSideVec2)
         joist1.Line2 = joist2.Line2.ToTranslate(eitherSideVec2)
         joist1.Poly = New Poly({joist1.Line1.Start, joist1.Line1.End, joist1.Line2.End, joist1.Line2.Start})

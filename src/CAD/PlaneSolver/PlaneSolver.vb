@@ -309,8 +309,8 @@ Public Class PlaneSolver
                     Next
                     If alreadyPresent = False Then
                         result.Add(solvedRoofFace)
-                        numSolvedSinceLastPass += 1
                     End If
+                    numSolvedSinceLastPass += 1
                     ' Stops after one face because setting SolvedFace changes the intersections
                     ' that other faces trim against. The next pass starts again from the shortest
                     ' base line.

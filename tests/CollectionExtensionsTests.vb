@@ -110,6 +110,7 @@ Public Class CollectionExtensionsTests
     <Fact>
     Public Sub DistinctBy_KeepsTheFirstItemPerKey()
         Assert.Equal({"apple", "banana"}, {"apple", "avocado", "banana"}.DistinctBy(Function(s) s(0)))
+        Assert.Equal({"a", ""}, {"a", "", ""}.DistinctBy(Function(s) If(s = "", Nothing, s)))
     End Sub
 
     <Fact>

@@ -55,6 +55,8 @@ Public Class ReflectionExtensionsTests
     <Fact>
     Public Sub GetEnumDisplayName_ReadsTheDisplayAttribute()
         Assert.Equal("Bright red", Colour.Red.GetEnumDisplayName())
+        Assert.Equal("Green", Colour.Green.GetEnumDisplayName())
+        Assert.Equal("5", CType(5, Colour).GetEnumDisplayName())
     End Sub
 
     <Theory>

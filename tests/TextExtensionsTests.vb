@@ -12,6 +12,7 @@ Public Class TextExtensionsTests
     <InlineData("hello world", 7, False, "hello world...")>
     <InlineData("abcdefghijkl", 10, True, "abcdefg...")>
     <InlineData("abc", 10, True, "abc")>
+    <InlineData("abcdefghij", 10, True, "abcdefghij")>
     <InlineData("abcdef", 2, True, "abcdef...")>
     Public Sub ShortenString_Branches(text As String, length As Integer, absolute As Boolean, expected As String)
         Assert.Equal(expected, text.ShortenString(length, absolute, "..."))
@@ -57,9 +58,9 @@ Public Class TextExtensionsTests
 
     <Fact>
     Public Sub EncryptDecrypt_RoundTripsOnlyWithTheSameEntropy()
-        Dim encrypted As String = "secret text".Encrypt("salt")
-        Assert.NotEqual("secret text", encrypted)
-        Assert.Equal("secret text", encrypted.Decrypt("salt"))
+        Dim encrypted As String = "secret café".Encrypt("salt")
+        Assert.NotEqual("secret café", encrypted)
+        Assert.Equal("secret café", encrypted.Decrypt("salt"))
         Assert.Null(encrypted.Decrypt("other"))
         Assert.Null("not base64!".Decrypt("salt"))
         Assert.Null(CStr(Nothing).Encrypt("salt"))

@@ -11,10 +11,10 @@ Public Class XmlExtensionsTests
         Return doc
     End Function
 
-    Private Shared Sub Invariant(test As Action)
+    Private Shared Sub CommaDecimal(test As Action)
         Dim saved As CultureInfo = Thread.CurrentThread.CurrentCulture
         Try
-            Thread.CurrentThread.CurrentCulture = CultureInfo.InvariantCulture
+            Thread.CurrentThread.CurrentCulture = New CultureInfo("de-DE")
             test()
         Finally
             Thread.CurrentThread.CurrentCulture = saved
@@ -23,7 +23,7 @@ Public Class XmlExtensionsTests
 
     <Fact>
     Public Sub GetDoubleFromAttribute_ReadsANodeFoundByXPath()
-        Invariant(Sub() Assert.Equal(2.5, Load().GetNodeFromXPath("/root/item").GetDoubleFromAttribute("w")))
+        CommaDecimal(Sub() Assert.Equal(2.5, Load().GetNodeFromXPath("/root/item").GetDoubleFromAttribute("w")))
     End Sub
 
     <Fact>
@@ -61,7 +61,7 @@ Public Class XmlExtensionsTests
     <Fact>
     Public Sub GetDoubleFromXPath_ParsesTheInnerTextOrThrows()
         Dim doc As XmlDocument = Load()
-        Invariant(Sub() Assert.Equal(1.25, doc.GetDoubleFromXPath("/root/item")))
+        CommaDecimal(Sub() Assert.Equal(1.25, doc.GetDoubleFromXPath("/root/item")))
         Assert.Contains("No inner text", Assert.Throws(Of Exception)(Sub() doc.GetDoubleFromXPath("/root/other[1]")).Message)
         Assert.Contains("did not return a double", Assert.Throws(Of Exception)(Sub() doc.GetDoubleFromXPath("/root/other[2]")).Message)
     End Sub

@@ -7,7 +7,7 @@ Namespace Extensions
 
         <Extension()>
         Public Function GetEnumDisplayName(ByVal enumType As [Enum]) As String
-            Return enumType.GetType().GetMember(enumType.ToString()).First().GetCustomAttribute(Of DisplayAttribute)().Name
+            Return If(enumType.GetType().GetMember(enumType.ToString()).FirstOrDefault()?.GetCustomAttribute(Of DisplayAttribute)()?.Name, enumType.ToString())
         End Function
 
         <Extension()>

@@ -305,7 +305,7 @@ Public Module LinqExtensions
         End Function
 
         Public Overloads Function GetHashCode(ByVal obj As T) As Integer Implements IEqualityComparer(Of T).GetHashCode
-            Return identitySelector.Invoke(obj).GetHashCode()
+            Return If(identitySelector.Invoke(obj)?.GetHashCode(), 0)
         End Function
     End Class
 

@@ -29,13 +29,13 @@ Public Module MathExtensions
     ''' <param name="value">Value to round.</param>
     ''' <param name="nearest">Number to round to.</param>
     Public Function RounUpToNearest(ByVal value As Double, ByVal nearest As Integer) As Double
-        ' Example: 41 with 10 gives 50, and 40 stays 40. For negatives, -25 with 10 gives -10.
+        ' Example: 41 with 10 gives 50, and 40 stays 40. For negatives, -25 with 10 gives -20.
         Dim lRemainder As Double = value Mod nearest
 
         If lRemainder = 0 Then
             Return value
         Else
-            Return (value - lRemainder) / nearest * nearest + nearest
+            Return (value - lRemainder) / nearest * nearest + If(lRemainder > 0, nearest, 0)
         End If
     End Function
 

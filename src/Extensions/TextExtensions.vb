@@ -17,7 +17,7 @@ Namespace Extensions
 			'Determine if we do not need shortened this as the string is already less than the max length
 			If isAbsoluteLength = False AndAlso (newLength + stringToAppend.Length) > stringToShorten.Length Then
 				Return stringToShorten
-			ElseIf isAbsoluteLength AndAlso (newLength - stringToAppend.Length) > stringToShorten.Length Then
+			ElseIf isAbsoluteLength AndAlso newLength >= stringToShorten.Length Then
 				Return stringToShorten
 			Else
 				'Determine the length of the output string
@@ -66,9 +66,8 @@ Namespace Extensions
 				Return Nothing
 			End If
 
-			' ASCII turns every non-ASCII character into '?', so such text does not round-trip.
 			' Decrypt must use the same encoding.
-			Dim data As Byte() = ASCIIEncoding.ASCII.GetBytes(plainText)
+			Dim data As Byte() = Encoding.UTF8.GetBytes(plainText)
 			Dim entropyBytes As Byte() = Nothing
 			If Not String.IsNullOrEmpty(entropy) Then
 				entropyBytes = ASCIIEncoding.ASCII.GetBytes(entropy)
@@ -104,7 +103,7 @@ Namespace Extensions
 				Dim encryptedDataFromText As Byte() = Convert.FromBase64String(encryptedText)
 				Dim decryptedData As Byte() = ProtectedData.Unprotect(encryptedDataFromText, entropyBytes, DataProtectionScope.CurrentUser)
 
-				Dim decryptedText As String = ASCIIEncoding.ASCII.GetString(decryptedData)
+				Dim decryptedText As String = Encoding.UTF8.GetString(decryptedData)
 
 				Return decryptedText
 			Catch ex As Exception

@@ -74,7 +74,8 @@ Namespace Extensions
 				Return parent
 			Else
 				For i As Integer = 0 To VisualTreeHelper.GetChildrenCount(parent) - 1
-					Dim element As FrameworkElement = CType(VisualTreeHelper.GetChild(parent, i), FrameworkElement)
+					Dim element As FrameworkElement = TryCast(VisualTreeHelper.GetChild(parent, i), FrameworkElement)
+					If element Is Nothing Then Continue For
 					Dim result = GetChild(element, name)
 					If result IsNot Nothing Then Return result
 				Next
@@ -131,11 +132,11 @@ Namespace Extensions
 			Dim list As New List(Of T)()
 			If parent Is Nothing Then Return list
 			For i As Integer = 0 To VisualTreeHelper.GetChildrenCount(parent) - 1
-				Dim child = CType(VisualTreeHelper.GetChild(parent, i), Visual)
+				Dim child = TryCast(VisualTreeHelper.GetChild(parent, i), Visual)
 				If TryCast(child, T) IsNot Nothing Then
 					list.Add(CType(child, T))
 				End If
-				If VisualTreeHelper.GetChildrenCount(child) > 0 Then
+				If child IsNot Nothing AndAlso VisualTreeHelper.GetChildrenCount(child) > 0 Then
 					list.AddRange(GetVisualChildren(Of T)(child))
 				End If
 			Next
@@ -146,7 +147,7 @@ Namespace Extensions
 			If parent Is Nothing Then Return Nothing
 			Dim child As T = Nothing
 			For i As Integer = 0 To VisualTreeHelper.GetChildrenCount(parent) - 1
-				Dim v As Visual = DirectCast(VisualTreeHelper.GetChild(parent, i), Visual)
+				Dim v As Visual = TryCast(VisualTreeHelper.GetChild(parent, i), Visual)
 				child = TryCast(v, T)
 				If child Is Nothing Then
 					child = GetVisualChild(Of T)(v)

@@ -31,9 +31,8 @@ Namespace Extensions
 				Throw New Exception("Attribute: " & attributeName & " was not found")
 			End If
 			Dim value As Double
-			' Double.TryParse uses the current culture, so "1.5" can fail or misread under a
-			' locale with a comma decimal separator.
-			If Double.TryParse(attr.InnerText, value) = False Then
+			' XML numbers use a dot decimal separator whatever the current culture.
+			If Double.TryParse(attr.InnerText, Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, Globalization.CultureInfo.InvariantCulture, value) = False Then
 				Throw New Exception("The inner text for attribute: " & attributeName & " did not return a double")
 			End If
 			Return value
@@ -93,7 +92,7 @@ Namespace Extensions
 				Throw New Exception("No inner text was found for xpath: " & xPathQuery)
 			End If
 			Dim value As Double
-			If Double.TryParse(node.InnerText, value) = False Then
+			If Double.TryParse(node.InnerText, Globalization.NumberStyles.Float Or Globalization.NumberStyles.AllowThousands, Globalization.CultureInfo.InvariantCulture, value) = False Then
 				Throw New Exception("The inner text for: " & xPathQuery & " did not return a double")
 			End If
 			Return value

@@ -30,7 +30,7 @@ Friend Class RequestFactory
         ' Proxy authentication
         If proxyConfiguration.ProxyType = ProxyType.UseWindowsProxy Then
             Request.Proxy = WebRequest.DefaultWebProxy
-            Request.Credentials = CredentialCache.DefaultCredentials
+            Request.Proxy.Credentials = CredentialCache.DefaultCredentials
 
         ElseIf proxyConfiguration.ProxyType = ProxyType.UseManualProxy Then
             proxy = New WebProxy(proxyConfiguration.Address, proxyConfiguration.Port)

@@ -28,15 +28,16 @@ Public Class WebGetter
             Request.KeepAlive = False
             ' HttpWebRequest throws WebException for error statuses. A success status other than
             ' 200 falls through to return False with ErrorDescription empty.
-            Dim resp As HttpWebResponse = CType(Request.GetResponse(), HttpWebResponse)
-            If (resp.StatusCode = System.Net.HttpStatusCode.OK) Then
-                Using file As FileStream = System.IO.File.OpenWrite(localFilename)
-                    Using receiveStream As Stream = resp.GetResponseStream
-                        receiveStream.CopyTo(file)
-                        Return True
+            Using resp As HttpWebResponse = CType(Request.GetResponse(), HttpWebResponse)
+                If (resp.StatusCode = System.Net.HttpStatusCode.OK) Then
+                    Using file As FileStream = System.IO.File.Create(localFilename)
+                        Using receiveStream As Stream = resp.GetResponseStream
+                            receiveStream.CopyTo(file)
+                            Return True
+                        End Using
                     End Using
-                End Using
-            End If
+                End If
+            End Using
         Catch ex As WebException
             ' A response means the server answered with an error status. Its body and status go to
             ' the log, while ErrorDescription gets only the exception message.
@@ -124,6 +125,7 @@ Public Class WebGetter
                 Return result
             Else
                 _errorDescription = "ServerStatusCode=" & CInt(resp.StatusCode) & ":" & resp.StatusDescription
+                resp.Close()
                 Return Nothing
             End If
         Catch ex As WebException

@@ -102,6 +102,7 @@ Public Class WebPoster
             Else
                 ' For a 204 reply this gives "ServerStatusCode=204:No Content".
                 _ErrorDescription = "ServerStatusCode=" & CType((response.StatusCode), Integer) & ":" & response.StatusDescription
+                response.Close()
 
                 Return Nothing
             End If

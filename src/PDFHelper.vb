@@ -16,6 +16,8 @@ Public Class PDFHelper
         importer.StartInfo = start
         Using proc = importer
             proc.Start()
+            ' The output is read to its end, so the importer never blocks on a full pipe.
+            proc.StandardOutput.ReadToEnd()
             proc.WaitForExit()
         End Using
         ' Success depends only on the error log. A missing or blank log means OK, and the log is

@@ -14,8 +14,9 @@ Public Module RegistryExtensions
         For Each subkeyName In source.GetSubKeyNames()
             Using subkeySource = source.OpenSubKey(subkeyName, False)
                 ' CreateSubKey opens the key when it already exists.
-                Dim subkeyDest = destination.CreateSubKey(subkeyName)
-                CopyTo(subkeySource, subkeyDest)
+                Using subkeyDest = destination.CreateSubKey(subkeyName)
+                    CopyTo(subkeySource, subkeyDest)
+                End Using
             End Using
         Next
     End Sub

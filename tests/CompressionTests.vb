@@ -40,6 +40,13 @@ Public Class CompressionTests
     End Sub
 
     <Fact>
+    Public Sub LoadXmlFile_ReadsPlainXmlThatStartsWithAByteOrderMark()
+        File.WriteAllText(_file, Xml, New UTF8Encoding(True))
+
+        Assert.Equal(Xml, GARTERO.IO.Compression.LoadXmlFile(_file).OuterXml)
+    End Sub
+
+    <Fact>
     Public Sub DecompressToFile_WritesTheUnzippedBytesOverALongerExistingFile()
         Dim data As Byte() = Encoding.UTF8.GetBytes(Xml)
         File.WriteAllBytes(_file, GZip(data))

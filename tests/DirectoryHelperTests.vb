@@ -74,6 +74,7 @@ Public Class DirectoryHelperTests
         Dim name = Write("Sub/a.txt", 1)
 
         Assert.Equal("Sub/a.txt", DirectoryHelper.GetRelativePath(name, _root.ToUpper()))
+        Assert.Equal("Sub/a.txt", DirectoryHelper.GetRelativePath(System.IO.Path.Combine(_root, "Sub", "..", "Sub", "a.txt"), _root))
         Assert.Null(DirectoryHelper.GetRelativePath(name, System.IO.Path.Combine(_root, "other")))
     End Sub
 

@@ -18,8 +18,7 @@ Public Class Compression
     ''' <returns>XmlDocument containing the contents of the file.</returns>
     ''' <remarks></remarks>
     Public Shared Function LoadXmlFile(ByVal filename As String) As XmlDocument
-        ' Detection looks only at the first byte, so any file that does not start with '<' takes
-        ' the gzip path.
+        ' Only a file that starts with the gzip signature takes the gzip path.
         If IsXmlFileCompressed(filename) Then
             Return DecompressToXml(filename)
         End If
@@ -68,15 +67,15 @@ Public Class Compression
     ''' </summary>
     ''' <param name="sourceFilename">The file to check for a payload. May be a text file, compressed file, etc.</param>
     ''' <returns>True if file's contents meet criteria and looks compressed.</returns>
-    ''' <remarks>I suppose you could get fancy, but this is just a quick read and see sort of thing. Reads the first few bytes and checks for a '<'.</remarks>
+    ''' <remarks>I suppose you could get fancy, but this is just a quick read and see sort of thing. Reads the first few bytes and checks for the gzip signature.</remarks>
     Public Shared Function IsXmlFileCompressed(ByVal sourceFilename As String) As Boolean
         Dim result = False
         Using sourceStream As New FileStream(sourceFilename, FileMode.Open, FileAccess.Read)
-            ' The buffer holds 127 bytes, but only bytes(0) is inspected. For an empty file Read
-            ' returns 0 and bytes(0) stays 0, so the file is reported as compressed.
+            ' The buffer holds 127 bytes, but only the first two are inspected: gzip data begins
+            ' with 1F 8B. Plain XML may begin with a byte-order mark, whitespace or UTF-16.
             Dim bytes(126) As Byte
             sourceStream.Read(bytes, 0, bytes.Length)
-            result = Not Char.ConvertFromUtf32(bytes(0)) = "<"
+            result = bytes(0) = &H1F AndAlso bytes(1) = &H8B
         End Using
         Return result
     End Function

@@ -235,11 +235,11 @@ Namespace IO
             Dim dir As DirectoryInfo = file.Directory
             Do While dir IsNot Nothing
                 ' Both sides are upper-cased, so the match ignores case as Windows paths do.
-                If dir.FullName.ToUpper() = dirName Then
-                    ' The offset assumes fullName begins with the root's full path. For example,
+                If dir.FullName.TrimEnd("\"c).ToUpper() = dirName Then
+                    ' The expanded file name begins with the root's full path. For example,
                     ' "C:\data\sub\a.txt" with root "C:\data" skips 8 characters and returns
                     ' "sub\a.txt".
-                    Return fullName.Substring(dirName.Length + 1)
+                    Return file.FullName.Substring(dirName.Length + 1)
                 End If
                 ' The file's own folder is checked first, so a file directly in root returns just
                 ' its name. The walk stops after the drive root.

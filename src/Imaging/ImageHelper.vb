@@ -13,13 +13,14 @@ Namespace Imaging
 ''' </summary>
 Public Class ImageHelper
     Public Shared Function BitmapFromSource(bitmapSource As BitmapSource) As System.Drawing.Bitmap
-        Using outStream = New MemoryStream()
-            Dim enc = New BmpBitmapEncoder
-            enc.Frames.Add(BitmapFrame.Create(bitmapSource))
-            enc.Save(outStream)
-            Dim result = New Bitmap(outStream)
-            Return result
-        End Using
+        ' GDI+ reads from the stream for the bitmap's whole life, so the stream is left open.
+        Dim outStream = New MemoryStream()
+        Dim enc = New BmpBitmapEncoder
+        enc.Frames.Add(BitmapFrame.Create(bitmapSource))
+        enc.Save(outStream)
+        outStream.Position = 0
+        Dim result = New Bitmap(outStream)
+        Return result
     End Function
     Public Shared Function BitmapImageFromFilename(ByVal filename As String) As BitmapImage
         Dim bmpImage = New BitmapImage
@@ -42,6 +43,7 @@ Public Class ImageHelper
         gfx = Graphics.FromImage(bmp)
         Dim myBrush As SolidBrush = New SolidBrush(col)
         gfx.FillRectangle(myBrush, 0, 0, width, height)
+        myBrush.Dispose()
         gfx.Dispose()
         bmp.Save(filename, System.Drawing.Imaging.ImageFormat.Png)
         bmp.Dispose()
@@ -65,11 +67,11 @@ Public Class ImageHelper
     Public Shared Function ImageFromBase64(ByVal base64String As String) As System.Drawing.Image
         ' Convert Base64 String to byte[]
         Dim imageBytes As Byte() = Convert.FromBase64String(base64String)
-        Using ms As New MemoryStream(imageBytes, 0, imageBytes.Length)
-            ' Convert byte[] to Image
-            Dim img = System.Drawing.Image.FromStream(ms, True)
-            Return img
-        End Using
+        ' GDI+ reads from the stream for the image's whole life, so the stream is left open.
+        Dim ms As New MemoryStream(imageBytes, 0, imageBytes.Length)
+        ' Convert byte[] to Image
+        Dim img = System.Drawing.Image.FromStream(ms, True)
+        Return img
     End Function
     Public Shared Function IsBmpImage(ByVal filename As String) As Boolean
         ' Only a .bmp file that exists and is not empty is read. Its first bytes are then compared
@@ -231,14 +233,14 @@ Public Class ImageHelper
     Public Shared Function ToWindowsFormImage(ByVal bitmapSource As BitmapSource) As System.Drawing.Image
         If bitmapSource Is Nothing Then Return Nothing
         Dim result As System.Drawing.Image
-        Using outStream = New MemoryStream()
-            ' JPEG is lossy and has no alpha, so transparency and exact pixels are lost.
-            Dim enc = New JpegBitmapEncoder()
-            enc.Frames.Add(BitmapFrame.Create(bitmapSource))
-            enc.Save(outStream)
-            outStream.Position = 0
-            result = System.Drawing.Image.FromStream(outStream)
-        End Using
+        ' GDI+ reads from the stream for the image's whole life, so the stream is left open.
+        Dim outStream = New MemoryStream()
+        ' JPEG is lossy and has no alpha, so transparency and exact pixels are lost.
+        Dim enc = New JpegBitmapEncoder()
+        enc.Frames.Add(BitmapFrame.Create(bitmapSource))
+        enc.Save(outStream)
+        outStream.Position = 0
+        result = System.Drawing.Image.FromStream(outStream)
         Return result
     End Function
     Public Shared Function ToWpfBitmap(ByVal bitmap As System.Drawing.Bitmap) As BitmapSource

@@ -171,7 +171,9 @@ Public Class DownloadManager
         SaveIndex(index)
         Dim hasNextChunk = DownloadNextChunk(index)
         If hasNextChunk = False Then
-            If DoesValidInstallerExist(index) = False Then
+            ' A chunk that failed leaves the download incomplete. It is fetched again at the next
+            ' Start, so the installer is built only once every chunk is in.
+            If DoesValidInstallerExist(index) = False AndAlso index.IsDownloadComplete(DownloadFolder) Then
                 BuildInstaller(index)
             End If
         End If
@@ -344,6 +346,8 @@ Public Class DownloadManager
         If index.CompareHash(computedHash) = False Then
             index.Status = DownloadIndex.DownloadIndexStatusEnum.HashInvalid
             SaveIndex(index)
+            ' A stale installer is removed so that BuildInstaller joins the chunks again.
+            File.Delete(installerPath)
             Return False
         End If
         Return True
@@ -374,7 +378,7 @@ Public Class DownloadManager
             Dim request As Net.HttpWebRequest = Net.WebRequest.Create(newVersion.DownloadUrl)
             response = request.GetResponse()
             newVersion.FileLength = response.ContentLength
-            If newVersion.FileLength = 0 Then Throw New InvalidOperationException("FileLength is zero")
+            If newVersion.FileLength <= 0 Then Throw New InvalidOperationException("FileLength is zero or unknown")
 
             If response.Headers.AllKeys.Contains("Content-MD5") Then
                 Dim MD5Header = response.GetResponseHeader("Content-MD5")
@@ -412,7 +416,7 @@ Public Class DownloadManager
         Dim computedHash As String = Nothing
         For retryCount = 0 To MAX_RETRY_COUNT
             Try
-                Using reader As New FileStream(filename, FileMode.Open)
+                Using reader As New FileStream(filename, FileMode.Open, FileAccess.Read)
                     Using md5 As New System.Security.Cryptography.MD5CryptoServiceProvider
                         Dim result = md5.ComputeHash(reader)
                         computedHash = BitConverter.ToString(result).Replace("-", String.Empty).ToLower

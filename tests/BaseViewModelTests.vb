@@ -33,4 +33,11 @@ Public Class BaseViewModelTests
         Assert.Equal({"DisplayName"}, changed)
     End Sub
 
+    <Fact>
+    Public Sub OverridePropertyIsReadOnlyAttribute_OnAPropertyWithoutOneLeavesTheSharedDefaultAlone()
+        Dim viewModel As New OrderEntryViewModel()
+        viewModel.OverridePropertyIsReadOnlyAttribute("IsInitializing", True)
+        Assert.False(ComponentModel.ReadOnlyAttribute.Default.IsReadOnly)
+    End Sub
+
 End Class

@@ -82,6 +82,7 @@ Namespace Messaging
         Public Sub ClearError()
             _HasError = False
             _ErrorMessage = Nothing
+            _Exception = Nothing
         End Sub
 
     End Class

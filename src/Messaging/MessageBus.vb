@@ -35,34 +35,37 @@ Namespace Messaging
             ' subscribers to a base type never see derived messages.
             If _subscribers.ContainsKey(GetType(TMessage)) Then
                 ' Dispatch runs over a copy, so a handler that subscribes or unsubscribes during
-                ' Publish does not invalidate the enumeration.
-                Dim handlers As List(Of Object) = _subscribers(GetType(TMessage)).ToList()
-                SyncLock handlers
-                    ' Handlers run in subscription order on the publishing thread, and one that
-                    ' throws does not stop the rest.
-                    For Each handler As Action(Of TMessage) In handlers
-                        Try
-                            'Invoke delegate
-                            handler.Invoke(message)
-                        Catch ex As Exception
-                            Dim errorMessage As String = String.Format("Error during message: {0}, Error: {1}", message.ToString(), ex.Message)
-
-                            message.SetError(errorMessage, ex)
-                            If _logger IsNot Nothing Then
-                                _logger.ErrorException(message.ErrorMessage, ex)
-                            End If
-
-                            ' SuppressMessageBusErrorMessage only skips the dialog; the error is
-                            ' logged either way. MessageBox.Show is modal and blocks the
-                            ' publishing thread until dismissed.
-                            If message.SuppressMessageBusErrorMessage = False Then
-                                'display immediately
-                                MessageBox.Show(errorMessage)
-                            End If
-
-                        End Try
-                    Next
+                ' Publish does not invalidate the enumeration. The copy is taken under the list's
+                ' own lock, which Subscribe and Unsubscribe hold while they change it.
+                Dim subscribed As List(Of Object) = _subscribers(GetType(TMessage))
+                Dim handlers As List(Of Object)
+                SyncLock subscribed
+                    handlers = subscribed.ToList()
                 End SyncLock
+                ' Handlers run in subscription order on the publishing thread, and one that
+                ' throws does not stop the rest.
+                For Each handler As Action(Of TMessage) In handlers
+                    Try
+                        'Invoke delegate
+                        handler.Invoke(message)
+                    Catch ex As Exception
+                        Dim errorMessage As String = String.Format("Error during message: {0}, Error: {1}", message.ToString(), ex.Message)
+
+                        message.SetError(errorMessage, ex)
+                        If _logger IsNot Nothing Then
+                            _logger.ErrorException(message.ErrorMessage, ex)
+                        End If
+
+                        ' SuppressMessageBusErrorMessage only skips the dialog; the error is
+                        ' logged either way. MessageBox.Show is modal and blocks the
+                        ' publishing thread until dismissed.
+                        If message.SuppressMessageBusErrorMessage = False Then
+                            'display immediately
+                            MessageBox.Show(errorMessage)
+                        End If
+
+                    End Try
+                Next
             End If
         End Sub
 

@@ -223,7 +223,7 @@ Namespace MVVMFramework.Converters
             ' The first key that prefixes the path wins, in dictionary enumeration order. Where
             ' one known folder lies inside another, that order decides the label.
             For Each kvp In lookupDict
-                If path.ToUpper().StartsWith(kvp.Key) Then
+                If path.ToUpper().StartsWith(kvp.Key) AndAlso (path.Length = kvp.Key.Length OrElse path(kvp.Key.Length) = "\"c) Then
 
                     'found match remove stem
                     path = path.Substring(kvp.Key.Length)

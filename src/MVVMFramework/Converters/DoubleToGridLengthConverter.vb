@@ -11,9 +11,9 @@ Public Class DoubleToGridLengthConverter
         Dim type As GridUnitType = GridUnitType.Pixel
 
         If (parameter IsNot Nothing AndAlso TypeOf (parameter) Is String) Then
-            ' TryParse is case-sensitive and on failure writes the enum default, Auto, not Pixel.
-            ' "Star" with value 2 gives 2*.
-            [Enum].TryParse(parameter, type)
+            ' TryParse is case-sensitive and on failure writes the enum default, Auto, so Pixel is
+            ' set again. "Star" with value 2 gives 2*.
+            If Not [Enum].TryParse(parameter, type) Then type = GridUnitType.Pixel
         End If
 
         Return New GridLength(CDbl(value), type)

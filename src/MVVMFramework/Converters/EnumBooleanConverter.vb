@@ -16,9 +16,9 @@ Public Class EnumBooleanConverter
             Return DependencyProperty.UnsetValue
         End If
 
-        ' A null value throws here. A combined flags value that is not a declared member gives
+        ' A null value, or a combined flags value that is not a declared member, gives
         ' UnsetValue.
-        If ([Enum].IsDefined(value.GetType(), value) = False) Then
+        If value Is Nothing OrElse ([Enum].IsDefined(value.GetType(), value) = False) Then
             Return DependencyProperty.UnsetValue
         End If
 
@@ -33,8 +33,9 @@ Public Class EnumBooleanConverter
             Return DependencyProperty.UnsetValue
         End If
 
-        ' Returns the parameter's member whatever Boolean arrives; targetType must be the enum
-        ' type.
+        ' Only a checked button sets the source to the parameter's member. An unchecked one leaves
+        ' the source as it is. targetType must be the enum type.
+        If Not True.Equals(value) Then Return System.Windows.Data.Binding.DoNothing
         Return [Enum].Parse(targetType, parameterString)
     End Function
 End Class

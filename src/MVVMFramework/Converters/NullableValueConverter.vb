@@ -12,10 +12,9 @@ Public Class NullableValueConverter
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object _
           Implements IValueConverter.ConvertBack
-        ' A null value from the target throws NullReferenceException here.
-        Dim valueAsString = value.ToString()
+        Dim valueAsString = value?.ToString()
 
-        ' Empty text goes to the source as Nothing; any other value goes unchanged.
+        ' Nothing and empty text go to the source as Nothing; any other value goes unchanged.
         If String.IsNullOrEmpty(valueAsString) Then Return Nothing
 
         Return value

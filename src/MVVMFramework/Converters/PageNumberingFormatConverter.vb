@@ -15,8 +15,10 @@ Public Class PageNumberingFormatConverter
     End Function
 
     Public Overrides Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As CultureInfo) As Object
-        ' The tokens are not turned back into {0} and {1}; edited text goes back as typed.
-        Return value
+        ' The tokens are turned back into the placeholders: "Page [current] of [total]" becomes
+        ' "Page {0} of {1}".
+        If Not TypeOf (value) Is String Then Return value
+        Return CStr(value).Replace("[current]", "{0}").Replace("[total]", "{1}")
     End Function
 End Class
 End Namespace

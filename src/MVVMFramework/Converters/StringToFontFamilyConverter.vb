@@ -7,8 +7,9 @@ Public Class StringToFontFamilyConverter
 	Implements IValueConverter
 
 	Public Function Convert(value As Object, targetType As Type, parameter As Object, culture As CultureInfo) As Object Implements IValueConverter.Convert
-		' An existing FontFamily passes through. Any other value becomes a family built from its
-		' string form.
+		' An existing FontFamily passes through. Nothing gives UnsetValue, so the binding falls
+		' back. Any other value becomes a family built from its string form.
+		If value Is Nothing Then Return System.Windows.DependencyProperty.UnsetValue
 		If value IsNot Nothing AndAlso TypeOf value Is FontFamily Then
 			Return value
 		End If

@@ -225,6 +225,8 @@ Namespace MVVMFramework.ProjectExplorer
         '''     Handles resetting the parent property on existing or removed child nodes.
         ''' </summary>
         Private Sub ChildrenCollectionChangedEvent(ByVal sender As Object, ByVal e As NotifyCollectionChangedEventArgs)
+            ' A move lists the node as both new and old, but it stays a child here unchanged.
+            If e.Action = NotifyCollectionChangedAction.Move Then Return
             If e.NewItems IsNot Nothing Then
                 For Each newChild As INode In e.NewItems
                     ' Setting Parent runs FixupParent, which removes the node from any previous

@@ -116,11 +116,12 @@ Namespace MVVMFramework.ViewModel
 
         ''' <summary>
         ''' The removal goes through Items_CollectionChanged, which disposes the item if it
-        ''' implements IDisposable.
+        ''' implements IDisposable. The selection is then cleared.
         ''' </summary>
         Public Sub RemoveSelectedItem()
             If (SelectedItem IsNot Nothing) Then
                 Items.Remove(SelectedItem)
+                SelectedItem = Nothing
             End If
         End Sub
 
@@ -363,10 +364,11 @@ Namespace MVVMFramework.ViewModel
 
         ''' <summary>
         ''' The list owns its items: every item in OldItems that implements IDisposable is disposed.
-        ''' Clear raises Reset with no OldItems, so cleared items are not disposed.
+        ''' A move keeps its item in the list, so it is not disposed. Clear raises Reset with no
+        ''' OldItems, so cleared items are not disposed.
         ''' </summary>
         Protected Overridable Sub Items_CollectionChanged(ByVal sender As Object, ByVal e As NotifyCollectionChangedEventArgs)
-            If e.OldItems IsNot Nothing Then
+            If e.OldItems IsNot Nothing AndAlso e.Action <> NotifyCollectionChangedAction.Move Then
                 For Each item In e.OldItems
                     Dim obj As T = item
                     If TypeOf obj Is IDisposable Then DirectCast(obj, IDisposable).Dispose()

@@ -106,13 +106,16 @@ Namespace MVVMFramework.ViewModel
         ''' <summary>
         ''' The change is made on the attribute object that TypeDescriptor caches for this type. It
         ''' therefore applies to every instance of the type, not only this one. It writes the
-        ''' attribute's private field by reflection.
+        ''' attribute's private field by reflection. A property that declares no ReadOnly attribute
+        ''' only has the shared default instance, which every other property uses too, so it is left
+        ''' as it is.
         ''' </summary>
         Public Sub OverridePropertyIsReadOnlyAttribute(propertyName As String, isReadOnly As Boolean)
             Dim pd As PropertyDescriptor = TypeDescriptor.GetProperties(Me.GetType())(propertyName)
             If pd Is Nothing Then Return
 
             Dim attr As ReadOnlyAttribute = CType(pd.Attributes(GetType(ReadOnlyAttribute)), ReadOnlyAttribute)
+            If attr Is ReadOnlyAttribute.Default Then Return
             Dim field As FieldInfo = attr.GetType().GetField("isReadOnly", BindingFlags.Instance Or BindingFlags.NonPublic)
             ' Skips the write when the attribute already holds the requested value.
             If DirectCast(field.GetValue(attr), Boolean) = isReadOnly Then Return
@@ -127,6 +130,7 @@ Namespace MVVMFramework.ViewModel
             If pd Is Nothing Then Return
 
             Dim attr As BrowsableAttribute = CType(pd.Attributes(GetType(BrowsableAttribute)), BrowsableAttribute)
+            If attr Is BrowsableAttribute.Default Then Return
             Dim field As FieldInfo = attr.GetType().GetField("browsable", BindingFlags.Instance Or BindingFlags.NonPublic)
             If DirectCast(field.GetValue(attr), Boolean) = isBrowsable Then Return
             field.SetValue(attr, isBrowsable)

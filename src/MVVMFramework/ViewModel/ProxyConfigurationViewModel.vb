@@ -111,6 +111,7 @@ Public Class ProxyConfigurationViewModel
             Else
                 CoreApplicationServices.MessageBoxDelegate.Invoke(String.Format("Network settings do not appear to be working. ServerStatusCode={0}:{1}", response.StatusCode, response.StatusDescription), Me.DisplayName, IntPtr.Zero, Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
             End If
+            response.Close()
         Catch ex As WebException
             ' Response is Nothing when no HTTP reply arrived, for example when the name lookup
             ' failed or the connection was refused. In that case only the exception text can be

@@ -10,7 +10,7 @@ Public Class StringToFontFamilyConverter
 		' An existing FontFamily passes through. Nothing gives UnsetValue, so the binding falls
 		' back. Any other value becomes a family built from its string form.
 		If value Is Nothing Then Return System.Windows.DependencyProperty.UnsetValue
-		If value IsNot Nothing AndAlso TypeOf value Is FontFamily Then
+		If TypeOf value Is FontFamily Then
 			Return value
 		End If
 		Return New FontFamily(value.ToString)

@@ -24,7 +24,9 @@ Public Class Utils
 
         Dim regKey As RegistryKey = rootKey
         For Each pathElement As String In pathElements
-            regKey = regKey.CreateSubKey(pathElement, RegistryKeyPermissionCheck.ReadWriteSubTree)
+            Dim subKey As RegistryKey = regKey.CreateSubKey(pathElement, RegistryKeyPermissionCheck.ReadWriteSubTree)
+            If regKey IsNot rootKey Then regKey.Close()
+            regKey = subKey
         Next
 
         Return regKey
@@ -77,20 +79,22 @@ Public Class Utils
         Const NoDescription As String = " file"
 
         Dim classesRootKey As RegistryKey = Microsoft.Win32.Registry.ClassesRoot
-        Dim extensionKey As RegistryKey = classesRootKey.OpenSubKey(fileExtension)
-        If extensionKey IsNot Nothing Then
-            ' The default value of the extension key names its file type key, and that key's
-            ' default value holds the description.
-            Dim filetypeKeyName As String = extensionKey.GetValue(String.Empty)
-            If Not String.IsNullOrEmpty(filetypeKeyName) Then
-                Dim filetypeKey As RegistryKey = classesRootKey.OpenSubKey(filetypeKeyName)
-                If filetypeKey IsNot Nothing Then
-                    ' When the file type key exists but has no default value, this returns Nothing
-                    ' rather than the fallback text.
-                    Return CStr(filetypeKey.GetValue(String.Empty))
+        Using extensionKey As RegistryKey = classesRootKey.OpenSubKey(fileExtension)
+            If extensionKey IsNot Nothing Then
+                ' The default value of the extension key names its file type key, and that key's
+                ' default value holds the description.
+                Dim filetypeKeyName As String = extensionKey.GetValue(String.Empty)
+                If Not String.IsNullOrEmpty(filetypeKeyName) Then
+                    Using filetypeKey As RegistryKey = classesRootKey.OpenSubKey(filetypeKeyName)
+                        If filetypeKey IsNot Nothing Then
+                            ' When the file type key exists but has no default value, this returns Nothing
+                            ' rather than the fallback text.
+                            Return CStr(filetypeKey.GetValue(String.Empty))
+                        End If
+                    End Using
                 End If
             End If
-        End If
+        End Using
 
         ' For example, ".xyz" with no registry entry gives ".xyz file".
         Return fileExtension & NoDescription

@@ -26,7 +26,12 @@ Public Class RecyclableMemoryStreamHelper
                 ' disposed here, so the caller owns it and must dispose it to return its blocks to
                 ' the pool.
                 Dim objStream As Stream = If(capacity > compressedBytes.Length, manager.GetStream(Nothing, capacity), manager.GetStream())
-                objGZIPStream.CopyTo(objStream)
+                Try
+                    objGZIPStream.CopyTo(objStream)
+                Catch
+                    objStream.Dispose()
+                    Throw
+                End Try
                 objGZIPStream.Close()
                 objStream.Position = 0
                 Return objStream

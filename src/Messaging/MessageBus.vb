@@ -71,21 +71,21 @@ Namespace Messaging
 
         Public Sub Subscribe(Of TMessage As Message)(ByVal handler As Action(Of TMessage)) Implements IMessageBus.Subscribe
             ' Subscribing the same delegate twice makes it run twice per Publish.
-            If _subscribers.ContainsKey(GetType(TMessage)) Then
-                Dim handlers = _subscribers(GetType(TMessage))
-                SyncLock handlers
-                    'Add Handler
-                    handlers.Add(handler)
-                End SyncLock
-            Else
-                SyncLock _subscribers
+            SyncLock _subscribers
+                If _subscribers.ContainsKey(GetType(TMessage)) Then
+                    Dim handlers = _subscribers(GetType(TMessage))
+                    SyncLock handlers
+                        'Add Handler
+                        handlers.Add(handler)
+                    End SyncLock
+                Else
                     Dim handlers As New List(Of Object) From {
                         handler
                     }
 
                     _subscribers(GetType(TMessage)) = handlers
-                End SyncLock
-            End If
+                End If
+            End SyncLock
         End Sub
 
 #Region "Unsubscribe releases the handler from the dictionary."
@@ -99,19 +99,19 @@ Namespace Messaging
             ' written lambda does not match. An unknown handler or type is ignored, and Remove
             ' takes out one occurrence. The type key is dropped with its last handler, so a later
             ' Subscribe starts a new list.
-            If _subscribers.ContainsKey(GetType(TMessage)) Then
-                Dim handlers = _subscribers(GetType(TMessage))
-                SyncLock handlers
-                    'Remove Handler
-                    handlers.Remove(handler)
-                    If handlers.Count = 0 Then
-                        SyncLock _subscribers
+            SyncLock _subscribers
+                If _subscribers.ContainsKey(GetType(TMessage)) Then
+                    Dim handlers = _subscribers(GetType(TMessage))
+                    SyncLock handlers
+                        'Remove Handler
+                        handlers.Remove(handler)
+                        If handlers.Count = 0 Then
                             'Remove Type
                             _subscribers.Remove(GetType(TMessage))
-                        End SyncLock
-                    End If
-                End SyncLock
-            End If
+                        End If
+                    End SyncLock
+                End If
+            End SyncLock
         End Sub
 #End Region
 

@@ -82,8 +82,15 @@ Public MustInherit Class BaseOnDemandLoadingNode(Of T)
 
 	Private Sub RunSync(isExpanding As Boolean)
 		' The load runs on the calling thread. Only the insertion and completion event are queued
-		' on the dispatcher at Render priority.
-		Dim loadedNode = GetOnDemandNodesFunction.Invoke(DataContext)
+		' on the dispatcher at Render priority. A load that throws clears IsLoading, so a later
+		' expand tries again.
+		Dim loadedNode As INode
+		Try
+			loadedNode = GetOnDemandNodesFunction.Invoke(DataContext)
+		Catch
+			IsLoading = False
+			Throw
+		End Try
 		Application.Current.Dispatcher.BeginInvoke(Sub()
 													   InsertNewNode(loadedNode, isExpanding)
 													   RaiseEvent OnDemandLoadingComplete(Me)

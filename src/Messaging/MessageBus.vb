@@ -33,11 +33,16 @@ Namespace Messaging
             ' Handlers are keyed by the generic TMessage, not the runtime type. Publish(Of
             ' Message)(x) for a derived x reaches only handlers subscribed for Message, and
             ' subscribers to a base type never see derived messages.
-            If _subscribers.ContainsKey(GetType(TMessage)) Then
+            ' The list is fetched under the dictionary lock, which Subscribe and Unsubscribe hold,
+            ' so a last handler unsubscribing on another thread cannot remove it in between.
+            Dim subscribed As List(Of Object) = Nothing
+            SyncLock _subscribers
+                _subscribers.TryGetValue(GetType(TMessage), subscribed)
+            End SyncLock
+            If subscribed IsNot Nothing Then
                 ' Dispatch runs over a copy, so a handler that subscribes or unsubscribes during
                 ' Publish does not invalidate the enumeration. The copy is taken under the list's
                 ' own lock, which Subscribe and Unsubscribe hold while they change it.
-                Dim subscribed As List(Of Object) = _subscribers(GetType(TMessage))
                 Dim handlers As List(Of Object)
                 SyncLock subscribed
                     handlers = subscribed.ToList()

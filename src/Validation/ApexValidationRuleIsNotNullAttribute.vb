@@ -16,8 +16,8 @@ Namespace Validation
             ' The rule type is closed at run time and created through its parameterless
             ' constructor. Without such a constructor, GetConstructor returns Nothing and this
             ' line throws.
-            Dim type1 As Type = GetType(IsNotNullApexValidationRule(Of )).MakeGenericType(t)
-            Dim result As ApexValidationRuleBase = type1.GetConstructor(Type.EmptyTypes).Invoke(Nothing)
+            Dim ruleType As Type = GetType(IsNotNullApexValidationRule(Of )).MakeGenericType(t)
+            Dim result As ApexValidationRuleBase = ruleType.GetConstructor(Type.EmptyTypes).Invoke(Nothing)
             result.Group = Me.Group
             result.Message = Me.Message
             result.Name = Me.Name

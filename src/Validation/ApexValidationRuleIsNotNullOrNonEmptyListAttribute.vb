@@ -15,8 +15,8 @@ Namespace Validation
         Public Overrides Function ToValidationRule(t As Type, propertyName As String) As ApexValidationRuleBase
             ' Closed over t by reflection. The rule class needs a public parameterless
             ' constructor, or this method throws.
-            Dim type1 As Type = GetType(IsNotNullOrNonEmptyListApexValidationRule(Of)).MakeGenericType(t)
-            Dim result As ApexValidationRuleBase = type1.GetConstructor(Type.EmptyTypes).Invoke(Nothing)
+            Dim ruleType As Type = GetType(IsNotNullOrNonEmptyListApexValidationRule(Of)).MakeGenericType(t)
+            Dim result As ApexValidationRuleBase = ruleType.GetConstructor(Type.EmptyTypes).Invoke(Nothing)
             result.Group = Me.Group
             result.Message = Me.Message
             result.Name = Me.Name

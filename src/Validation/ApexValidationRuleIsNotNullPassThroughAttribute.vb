@@ -12,8 +12,8 @@ Namespace Validation
         Public Overrides Function ToValidationRule(t As Type, propertyName As String) As ApexValidationRuleBase
             ' Reuses the not-null rule. With PassThrough type, a failure gives PassThroughFailed
             ' with no error counted, and a success lets child rules run.
-            Dim type1 As Type = GetType(IsNotNullApexValidationRule(Of )).MakeGenericType(t)
-            Dim result As ApexValidationRuleBase = type1.GetConstructor(Type.EmptyTypes).Invoke(Nothing)
+            Dim ruleType As Type = GetType(IsNotNullApexValidationRule(Of )).MakeGenericType(t)
+            Dim result As ApexValidationRuleBase = ruleType.GetConstructor(Type.EmptyTypes).Invoke(Nothing)
             result.Group = Me.Group
             result.Message = Me.Message
             result.Name = Me.Name

@@ -27,10 +27,7 @@ Namespace Validation
 
     Private Sub SetUpFunction()
       ValidationFunction = Function(x, y)
-                             Dim prop As Object
-                             prop = CType(x, Object)
-
-                             Dim propValue As Object = ObjectExtensions.GetPropertyValue(prop, PropertyName)
+                             Dim propValue As Object = ObjectExtensions.GetPropertyValue(x, PropertyName)
                              ' A Nothing property value also fails this type test and throws, so a
                              ' null property never passes.
                              If TypeOf propValue IsNot T2 Then

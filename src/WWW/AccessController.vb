@@ -385,9 +385,9 @@ Namespace WWW
             Dim success As Boolean
 
             If node IsNot Nothing Then
-                Dim n2 As XmlNode = node.SelectSingleNode("//success")
+                Dim successNode As XmlNode = node.SelectSingleNode("//success")
                 ' Non-Boolean text in success throws InvalidCastException.
-                If (n2 IsNot Nothing) AndAlso CBool(n2.InnerText) Then
+                If (successNode IsNot Nothing) AndAlso CBool(successNode.InnerText) Then
                     success = True
                 End If
             End If

@@ -712,7 +712,7 @@ Public Class RegistrationViewModel
     End Sub
 
     Private Function ValidateEmailAddress(ByVal emailAddress As String) As Boolean
-        Dim m_strIllegalChars As String = "abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ0123456789! # @ $ % & ' * + - / = ? ^ _ ` { | } ~."
+        Dim legalChars As String = "abcdefghijklmnopqrstuvwxyzABCDEFGHIJKLMNOPQRSTUVWXYZ0123456789! # @ $ % & ' * + - / = ? ^ _ ` { | } ~."
         Dim nameString As String, domainString As String
         Try
             If emailAddress Is Nothing Then Return False
@@ -735,7 +735,7 @@ Public Class RegistrationViewModel
             If domainString.IndexOf(".") < 0 Then Return False
             '// Check for illegal characters in email.
             For c As Integer = 0 To emailAddress.Length - 1
-                If m_strIllegalChars.IndexOf(emailAddress.Substring(c, 1)) < 0 Then Return False
+                If legalChars.IndexOf(emailAddress.Substring(c, 1)) < 0 Then Return False
             Next
         Catch ex As Exception
             Return False

@@ -117,13 +117,13 @@ Public Class WebPoster
                     Using responseReader = New System.IO.StreamReader(responseStream)
                         Dim httpStatusCode = "HttpStatusCode: " & CType((CType((ex1.Response), Net.HttpWebResponse).StatusCode), Integer)
 
-                        Dim _response = responseReader.ReadToEnd()
-                        Dim _httpStatusCode = CType((ex1.Response), Net.HttpWebResponse).StatusCode
+                        Dim errorMessage = responseReader.ReadToEnd()
+                        Dim status = CType((ex1.Response), Net.HttpWebResponse).StatusCode
 
                         ' ErrorDescription gets the exception message. The server's error body
                         ' goes only to the log.
                         _ErrorDescription = ex1.Message
-                        CoreApplicationServices.LogManager.GetLogger().ErrorException(String.Format("WebPoster.PostItInternal: {0} {1} ErrorMessage: {2} httpStatusCode: {3}{4}", _url, httpStatusCode, _response, _httpStatusCode, Environment.NewLine), ex1)
+                        CoreApplicationServices.LogManager.GetLogger().ErrorException(String.Format("WebPoster.PostItInternal: {0} {1} ErrorMessage: {2} httpStatusCode: {3}{4}", _url, httpStatusCode, errorMessage, status, Environment.NewLine), ex1)
 
                     End Using
                 End Using

@@ -220,11 +220,11 @@ Namespace CAD.Joists
 
               Dim endJoist As New Joist(JoistTypeEnum.End, line2, line2.ToTranslate(line1Translate2))
               For bIndex = 0 To joistLines.Count - 1
-                  Dim tObj = joistLines(bIndex)
-                  If line1.IsParallel(line2, 0.001) AndAlso endJoist.Poly.DoesPolyIntersect(tObj.Poly, 0.0001) Then
+                  Dim otherJoist = joistLines(bIndex)
+                  If line1.IsParallel(line2, 0.001) AndAlso endJoist.Poly.DoesPolyIntersect(otherJoist.Poly, 0.0001) Then
                     ' Perpendicular gap between the end joist's start centre and the overlapping
                     ' joist's centre line.
-                    Dim iPnt = Functions.PerpPointOnLine(tObj.JoistCentrePointStart, tObj.JoistCentrePointEnd, endJoist.JoistCentrePointStart)
+                    Dim iPnt = Functions.PerpPointOnLine(otherJoist.JoistCentrePointStart, otherJoist.JoistCentrePointEnd, endJoist.JoistCentrePointStart)
                     Dim iPntDist = iPnt.Distance(endJoist.JoistCentrePointStart)
                     If iPntDist > 0 Then
                       Dim newV = endJoist.JoistCentrePointStart.GetVectorTo(iPnt)
@@ -232,11 +232,11 @@ Namespace CAD.Joists
                       ' apart. With thickness 50 and a gap of 20, it moves 30 away from the end
                       ' joist.
                       newV = newV.ToSetMagnitude(joistThickness - iPntDist)
-                      tObj.Move(newV)
+                      otherJoist.Move(newV)
                       ' A moved joist that is longer than the end joist replaces it, copied one
                       ' thickness back from the moved joist.
-                      If tObj.Line1.Length > endJoist.Line1.Length Then
-                        endJoist = tObj.Copy(JoistTypeEnum.End, line1Translate2.ToInvert)
+                      If otherJoist.Line1.Length > endJoist.Line1.Length Then
+                        endJoist = otherJoist.Copy(JoistTypeEnum.End, line1Translate2.ToInvert)
                       End If
                     Else
                       ' Centre lines that coincide mean a joist already sits on this edge, so no

@@ -43,12 +43,12 @@ Public Class PlaneSolver
             End If
 
             'check if existing faces are coplanar to this face and if so get the coincident line
-            Dim lessens As List(Of Point3D) = faceToSolve.GetPlaneIntersection(face.Plane)
+            Dim intersection As List(Of Point3D) = faceToSolve.GetPlaneIntersection(face.Plane)
 
-            If lessens.Count > 1 Then
-                For i As Integer = 1 To lessens.Count - 1
-                    Dim startPoint As Point3D = lessens(i - 1)
-                    Dim endPoint As Point3D = lessens(i)
+            If intersection.Count > 1 Then
+                For i As Integer = 1 To intersection.Count - 1
+                    Dim startPoint As Point3D = intersection(i - 1)
+                    Dim endPoint As Point3D = intersection(i)
 
                     If face.SolvedFace IsNot Nothing Then
                         ' Against an already solved face, only the parts of the intersection
@@ -192,8 +192,8 @@ Public Class PlaneSolver
                 Continue For
             End If
 
-            Dim ptr3 As Vec2 = roofLine.GetNormal2
-            Dim v1 As Vec2 = ptr3.ToSetMagnitude(dist)
+            Dim normal As Vec2 = roofLine.GetNormal2
+            Dim v1 As Vec2 = normal.ToSetMagnitude(dist)
             Dim v2 As Vec2 = roofLine.GetVector
             Dim v3 As Vec2 = v2.ToSetMagnitude(dist)
             Dim v4 As Vec2 = v3.ToInvert

@@ -287,8 +287,8 @@ Public Class Manager
         '' but we want to list them as different build phases on the quote.
         '' BuildPhaseName = 'Fuzzy Logic Add-ons'
         '' BuildPhaseNameInOutputs = 'Fuzzy Logic'
-        Using otherCommand As New SqlCeCommand("SELECT BuildPhaseName, BuildPhaseNameInOutputs FROM BuildPhases", connection)
-            Using reader = otherCommand.ExecuteReader()
+        Using buildPhasesCommand As New SqlCeCommand("SELECT BuildPhaseName, BuildPhaseNameInOutputs FROM BuildPhases", connection)
+            Using reader = buildPhasesCommand.ExecuteReader()
                 While reader.Read()
                     If Not IsDBNull(reader("BuildPhaseName")) AndAlso
                         Not IsDBNull(reader("BuildPhaseNameInOutputs")) AndAlso
@@ -438,11 +438,11 @@ Public Class Manager
                 ' TOP 1 yields at most one row, so this loop runs once at most.
                 While reader.Read()
                     If Not IsDBNull(reader("Settings")) Then
-                        Dim arr As Byte() = CType(reader("Settings"), Byte())
-                        If arr IsNot Nothing Then
+                        Dim settingsBytes As Byte() = CType(reader("Settings"), Byte())
+                        If settingsBytes IsNot Nothing Then
                             ' ASCII decoding turns every byte above 127 into '?', so non-ASCII
                             ' text in the settings does not survive.
-                            quoteSettings = System.Text.Encoding.ASCII.GetString(arr)
+                            quoteSettings = System.Text.Encoding.ASCII.GetString(settingsBytes)
                         End If
                     End If
                 End While
@@ -566,10 +566,10 @@ Public Class Manager
     Protected Shared Function DoesTableExist(tableName As String, connection As SqlCeConnection) As Boolean
         Dim existCount As Integer
 
-        Using chartDataLinksCheckCommand As New SqlCeCommand("SELECT COUNT(*) FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = @a", connection)
-            chartDataLinksCheckCommand.Parameters.AddWithValue("@a", tableName)
+        Using tableExistsCommand As New SqlCeCommand("SELECT COUNT(*) FROM INFORMATION_SCHEMA.TABLES WHERE TABLE_NAME = @a", connection)
+            tableExistsCommand.Parameters.AddWithValue("@a", tableName)
             '' Will return either 0 or 1
-            If Not Integer.TryParse(chartDataLinksCheckCommand.ExecuteScalar().ToString(), existCount) Then
+            If Not Integer.TryParse(tableExistsCommand.ExecuteScalar().ToString(), existCount) Then
                 existCount = 0
             End If
         End Using
@@ -732,11 +732,11 @@ Public Class Manager
                             End Using
                         Else
                             '' Doesn't exist in ChartData. INSERT
-                            Using updateCommand As New SqlCeCommand("INSERT INTO ChartData (BuildPhase, Duration, StartDay) VALUES (@a, @b, @c)", connection)
-                                updateCommand.Parameters.AddWithValue("@a", item.PhaseName)
-                                updateCommand.Parameters.AddWithValue("@b", (item.EndDate.Date - item.StartDate.Date).Days)
-                                updateCommand.Parameters.AddWithValue("@c", (item.StartDate.Date - minExistingStartDate).Days)
-                                updateCommand.ExecuteNonQuery()
+                            Using addCommand As New SqlCeCommand("INSERT INTO ChartData (BuildPhase, Duration, StartDay) VALUES (@a, @b, @c)", connection)
+                                addCommand.Parameters.AddWithValue("@a", item.PhaseName)
+                                addCommand.Parameters.AddWithValue("@b", (item.EndDate.Date - item.StartDate.Date).Days)
+                                addCommand.Parameters.AddWithValue("@c", (item.StartDate.Date - minExistingStartDate).Days)
+                                addCommand.ExecuteNonQuery()
                             End Using
                         End If
                     End Using

@@ -119,15 +119,15 @@ Namespace IO
 				End If
 
 				If System.IO.File.Exists(jsonFilePath) Then
-					Dim obj As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(System.IO.File.ReadAllText(jsonFilePath))
-					Dim businessInfo As Newtonsoft.Json.Linq.JToken = obj.SelectToken("business")
+					Dim info As Newtonsoft.Json.Linq.JObject = Newtonsoft.Json.Linq.JObject.Parse(System.IO.File.ReadAllText(jsonFilePath))
+					Dim businessInfo As Newtonsoft.Json.Linq.JToken = info.SelectToken("business")
 					' Personal is only read when there is no business section at all. A business
 					' section without a path leaves UserFolder unset.
 					If businessInfo IsNot Nothing Then
 						Dim token = businessInfo.SelectToken("path")
 						If token IsNot Nothing Then UserFolder = token.ToString()
 					Else
-						Dim personalInfo As Newtonsoft.Json.Linq.JToken = obj.SelectToken("personal")
+						Dim personalInfo As Newtonsoft.Json.Linq.JToken = info.SelectToken("personal")
 						If personalInfo IsNot Nothing Then
 							Dim token = personalInfo.SelectToken("path")
 							If token IsNot Nothing Then UserFolder = token.ToString()

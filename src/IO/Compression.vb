@@ -92,11 +92,11 @@ Public Class Compression
                 ' FileMode.Create truncates an existing destination file.
                 Using destinationStream As New FileStream(destinationFilename, FileMode.Create, FileAccess.Write)
                     Dim buffer(4095) As Byte
-                    Dim num As Integer = decompressedStream.Read(buffer, 0, buffer.Length)
+                    Dim bytesRead As Integer = decompressedStream.Read(buffer, 0, buffer.Length)
                     ' The loop ends when Read returns 0 at the end of the decompressed data.
-                    Do While (num <> 0)
-                        destinationStream.Write(buffer, 0, num)
-                        num = decompressedStream.Read(buffer, 0, buffer.Length)
+                    Do While (bytesRead <> 0)
+                        destinationStream.Write(buffer, 0, bytesRead)
+                        bytesRead = decompressedStream.Read(buffer, 0, buffer.Length)
                     Loop
                 End Using
             End Using
@@ -116,12 +116,12 @@ Public Class Compression
                 Dim buffer(4095) As Byte
                 Dim utf8 As Decoder = Encoding.UTF8.GetDecoder()
                 Dim chars(Encoding.UTF8.GetMaxCharCount(buffer.Length)) As Char
-                Dim num As Integer = decompressedStream.Read(buffer, 0, buffer.Length)
-                Do While (num <> 0)
+                Dim bytesRead As Integer = decompressedStream.Read(buffer, 0, buffer.Length)
+                Do While (bytesRead <> 0)
                     '' Read the bytes, just in case.
 
-                    strBuilder.Append(chars, 0, utf8.GetChars(buffer, 0, num, chars, 0))
-                    num = decompressedStream.Read(buffer, 0, buffer.Length)
+                    strBuilder.Append(chars, 0, utf8.GetChars(buffer, 0, bytesRead, chars, 0))
+                    bytesRead = decompressedStream.Read(buffer, 0, buffer.Length)
                 Loop
                 ' The trailing newline is whitespace after the root element, which LoadXml
                 ' accepts.

@@ -288,7 +288,7 @@ Namespace IO
                 ' A supplied extension replaces the random one. Collapsing ".." lets callers pass
                 ' "txt" or ".txt", and both give a name like "abcdefgh.txt".
                 file = Path.GetFileNameWithoutExtension(file)
-                file &= String.Concat(If(extension Is Nothing, "", "." & extension)).ToString
+                file &= String.Concat(If(extension Is Nothing, "", "." & extension))
                 file = file.Replace("..", ".")
             End If
 

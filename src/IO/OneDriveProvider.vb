@@ -92,7 +92,7 @@ Namespace IO
                         sid = WindowsIdentity.GetCurrent().User.Value
                         ' Both the key name and the value name are built from the user's SID.
                         keyPath = "SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\SyncRootManager\OneDrive!" & sid & "!Personal\UserSyncRoots"
-                        If RegOpenKeyEx(HKEY_LOCAL_MACHINE, keyPath, 0, KEY_READ, personalKey) = 0 Then
+                        If RegOpenKeyEx(HKEY_LOCAL_MACHINE, keyPath, 0, KEY_READ, personalKey) = ERROR_SUCCESS Then
                             folder = RegQueryValue(personalKey, sid)
                         End If
                         RegCloseKey(personalKey)
@@ -102,7 +102,7 @@ Namespace IO
                     If folder Is Nothing Then
                         Dim businessSid As String = WindowsIdentity.GetCurrent().User.Value
                         Dim businessKeyPath As String = "SOFTWARE\Microsoft\Windows\CurrentVersion\Explorer\SyncRootManager\OneDrive!" & businessSid & "!Business1\UserSyncRoots"
-                        If RegOpenKeyEx(HKEY_LOCAL_MACHINE, businessKeyPath, 0, KEY_READ, businessKey) = 0 Then
+                        If RegOpenKeyEx(HKEY_LOCAL_MACHINE, businessKeyPath, 0, KEY_READ, businessKey) = ERROR_SUCCESS Then
                             folder = RegQueryValue(businessKey, businessSid)
                         End If
                         RegCloseKey(businessKey)
@@ -151,7 +151,7 @@ Namespace IO
             If errorCode = 2 Then
                 result = defaultValue
             Else
-                If errorCode <> 0 Then
+                If errorCode <> ERROR_SUCCESS Then
                     Throw New Win32Exception(errorCode)
                 End If
                 Select Case valueType

@@ -106,11 +106,11 @@ Public Class Utils
     ''' </summary>
     Public Shared Function GetHexStringFromBase64(ByVal base64String As String) As String
         Dim bytes = Convert.FromBase64String(base64String)
-        Dim c As New StringBuilder(bytes.Length * 2)
-        For Each digit In bytes
-            c.AppendFormat("{0:x2}", digit)
+        Dim hex As New StringBuilder(bytes.Length * 2)
+        For Each value In bytes
+            hex.AppendFormat("{0:x2}", value)
         Next
-        Return c.ToString()
+        Return hex.ToString()
     End Function
 
     Public Shared Function GetOperatingSystemNameAndArchitecture() As String

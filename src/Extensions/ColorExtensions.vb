@@ -15,7 +15,7 @@ Public Module ColorExtensions
 #Region " Hue Saturation Value (HSV) functions"
     <Runtime.CompilerServices.Extension>
     Public Function ToSystemDrawingColor(ByRef mediaColor As System.Windows.Media.Color) As System.Drawing.Color
-        Return System.Drawing.Color.FromArgb(CInt(mediaColor.A), CInt(mediaColor.R), CInt(mediaColor.G), CInt(mediaColor.B))
+        Return System.Drawing.Color.FromArgb(mediaColor.A, mediaColor.R, mediaColor.G, mediaColor.B)
     End Function
 
     <Runtime.CompilerServices.Extension>
@@ -58,29 +58,29 @@ Public Module ColorExtensions
 
         ' Splits the colour wheel into six 60-degree sectors. Mod 6 maps a hue of 360 back to
         ' sector 0. Example: a hue of 150 gives sector 2 with a fraction of 0.5 on the next line.
-        Dim chroma As Integer = Convert.ToInt32(Math.Floor(hue / 60)) Mod 6
-        Dim min As Double = hue / 60 - Math.Floor(hue / 60)
+        Dim sector As Integer = Convert.ToInt32(Math.Floor(hue / 60)) Mod 6
+        Dim fraction As Double = hue / 60 - Math.Floor(hue / 60)
         Dim v As Double = brightness * 255
         ' Value and Saturation are expected in the range 0 to 1. Outside that range the results
         ' fall outside 0..255 before the Byte conversion.
-        Dim [byte] As Byte = CType(Convert.ToInt32(v), Byte)
-        Dim [byteIfSaturated] As Byte = CType(Convert.ToInt32(v * (1 - saturation)), Byte)
-        Dim [byteIfFullySaturated] As Byte = CType(Convert.ToInt32(v * (1 - min * saturation)), Byte)
-        Dim byteIfFullyInvertedSaturated As Byte = CType(Convert.ToInt32(v * (1 - (1 - min) * saturation)), Byte)
+        Dim valueByte As Byte = CType(Convert.ToInt32(v), Byte)
+        Dim minByte As Byte = CType(Convert.ToInt32(v * (1 - saturation)), Byte)
+        Dim fallingByte As Byte = CType(Convert.ToInt32(v * (1 - fraction * saturation)), Byte)
+        Dim risingByte As Byte = CType(Convert.ToInt32(v * (1 - (1 - fraction) * saturation)), Byte)
 
         ' Alpha is always 255, so converting a translucent colour to HSV and back makes it opaque.
-        If chroma = 0 Then
-            Return System.Windows.Media.Color.FromArgb(255, [byte], byteIfFullyInvertedSaturated, [byteIfSaturated])
-        ElseIf chroma = 1 Then
-            Return System.Windows.Media.Color.FromArgb(255, [byteIfFullySaturated], [byte], [byteIfSaturated])
-        ElseIf chroma = 2 Then
-            Return System.Windows.Media.Color.FromArgb(255, [byteIfSaturated], [byte], byteIfFullyInvertedSaturated)
-        ElseIf chroma = 3 Then
-            Return System.Windows.Media.Color.FromArgb(255, [byteIfSaturated], [byteIfFullySaturated], [byte])
-        ElseIf chroma = 4 Then
-            Return System.Windows.Media.Color.FromArgb(255, byteIfFullyInvertedSaturated, [byteIfSaturated], [byte])
+        If sector = 0 Then
+            Return System.Windows.Media.Color.FromArgb(255, valueByte, risingByte, minByte)
+        ElseIf sector = 1 Then
+            Return System.Windows.Media.Color.FromArgb(255, fallingByte, valueByte, minByte)
+        ElseIf sector = 2 Then
+            Return System.Windows.Media.Color.FromArgb(255, minByte, valueByte, risingByte)
+        ElseIf sector = 3 Then
+            Return System.Windows.Media.Color.FromArgb(255, minByte, fallingByte, valueByte)
+        ElseIf sector = 4 Then
+            Return System.Windows.Media.Color.FromArgb(255, risingByte, minByte, valueByte)
         Else
-            Return System.Windows.Media.Color.FromArgb(255, [byte], [byteIfSaturated], [byteIfFullySaturated])
+            Return System.Windows.Media.Color.FromArgb(255, valueByte, minByte, fallingByte)
         End If
     End Function
 

@@ -64,8 +64,7 @@ Namespace Extensions
             ' Local and Unspecified values are treated as local time and converted to UTC first.
             ' Converting the seconds to Long rounds rather than truncates. Example: 1970-01-02
             ' 00:00 UTC gives 86400.
-            Dim epochDate As Long = CType((CType([date].ToUniversalTime, DateTimeOffset) - New DateTimeOffset(1970, 1, 1, 0, 0, 0, TimeSpan.Zero)).TotalSeconds, Long)
-            Return epochDate
+            Return CType((CType([date].ToUniversalTime, DateTimeOffset) - New DateTimeOffset(1970, 1, 1, 0, 0, 0, TimeSpan.Zero)).TotalSeconds, Long)
         End Function
 
 

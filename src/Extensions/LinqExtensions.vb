@@ -122,13 +122,13 @@ Public Module LinqExtensions
         ' order is kept and nothing is sorted.
         If source Is Nothing Then Return Nothing
 
-        Dim sorted As New List(Of T)
+        Dim result As New List(Of T)
 
         For Each itm In source
-            If TypeOf itm Is T Then sorted.Add(CType(itm, T))
+            If TypeOf itm Is T Then result.Add(CType(itm, T))
         Next
 
-        Return sorted
+        Return result
     End Function
 
     ''' <summary>

@@ -61,23 +61,23 @@ Public Module ObjectExtensions
 
         ' Example: "Customer.Address.City" reads Customer, then Address on that, and returns City.
         ' Property names are matched case-sensitively against public properties.
-        Dim pieces As List(Of String) = propertyName.Split("."c).Cast(Of String).ToList
-        Dim obj As Object = dataContext
+        Dim pieces As List(Of String) = propertyName.Split("."c).ToList
+        Dim current As Object = dataContext
         Dim result As Object = Nothing
 
         For i As Integer = 0 To pieces.Count - 1
             Dim piece As String = pieces(i)
             If i = pieces.Count - 1 Then
-                Dim propertyValue = obj.GetType().GetProperty(piece)
+                Dim propertyInfo = current.GetType().GetProperty(piece)
 
-                If propertyValue Is Nothing Then
+                If propertyInfo Is Nothing Then
                     ' The message contains the whole path, not only the missing last segment.
-                    Throw New NullReferenceException(String.Format("ObjectExtensions.GetPropertyValue: Cannot find property '{0}' on class '{1}'", propertyName, obj.GetType().FullName))
+                    Throw New NullReferenceException(String.Format("ObjectExtensions.GetPropertyValue: Cannot find property '{0}' on class '{1}'", propertyName, current.GetType().FullName))
                 End If
 
-                result = propertyValue.GetValue(obj, Nothing)
+                result = propertyInfo.GetValue(current, Nothing)
             Else
-                obj = obj.GetType().GetProperty(piece).GetValue(obj, Nothing)
+                current = current.GetType().GetProperty(piece).GetValue(current, Nothing)
             End If
         Next
 

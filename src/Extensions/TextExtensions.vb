@@ -76,9 +76,7 @@ Namespace Extensions
 			' CurrentUser scope means only the same Windows user can decrypt, and the entropy must
 			' match exactly. Empty entropy is treated the same as none.
 			Dim encryptedData As Byte() = ProtectedData.Protect(data, entropyBytes, DataProtectionScope.CurrentUser)
-			Dim encryptedText As String = Convert.ToBase64String(encryptedData)
-
-			Return encryptedText
+			Return Convert.ToBase64String(encryptedData)
 		End Function
 
 		<Extension()>
@@ -103,9 +101,7 @@ Namespace Extensions
 				Dim encryptedDataFromText As Byte() = Convert.FromBase64String(encryptedText)
 				Dim decryptedData As Byte() = ProtectedData.Unprotect(encryptedDataFromText, entropyBytes, DataProtectionScope.CurrentUser)
 
-				Dim decryptedText As String = Encoding.UTF8.GetString(decryptedData)
-
-				Return decryptedText
+				Return Encoding.UTF8.GetString(decryptedData)
 			Catch ex As Exception
 				Return Nothing
 			End Try

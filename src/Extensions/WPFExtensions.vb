@@ -116,8 +116,7 @@ Namespace Extensions
 
 					Dim child = DirectCast(VisualTreeHelper.GetChild(parent, i), Visual)
 					If TryCast(child, T) IsNot Nothing Then
-						Dim t1 As T = TryCast(child, T)
-						list.Add(t1)
+						list.Add(TryCast(child, T))
 					End If
 					If VisualTreeHelper.GetChildrenCount(child) > 0 Then
 						list.AddRange(GetChildren(Of T)(child))
@@ -167,8 +166,7 @@ Namespace Extensions
 			' descended into, so ContentElement subtrees are not searched.
 			For Each o As Object In LogicalTreeHelper.GetChildren(parent)
 				If TryCast(o, T) IsNot Nothing Then
-					Dim t1 As T = TryCast(o, T)
-					list.Add(t1)
+					list.Add(TryCast(o, T))
 				End If
 				If TypeOf o Is Visual Then
 					list.AddRange(GetLogicalChildren(Of T)(DirectCast(o, Visual)))

@@ -19,8 +19,7 @@ Public Class ImageHelper
         enc.Frames.Add(BitmapFrame.Create(bitmapSource))
         enc.Save(outStream)
         outStream.Position = 0
-        Dim result = New Bitmap(outStream)
-        Return result
+        Return New Bitmap(outStream)
     End Function
     Public Shared Function BitmapImageFromFilename(ByVal filename As String) As BitmapImage
         Dim bmpImage = New BitmapImage
@@ -70,26 +69,25 @@ Public Class ImageHelper
         ' GDI+ reads from the stream for the image's whole life, so the stream is left open.
         Dim ms As New MemoryStream(imageBytes, 0, imageBytes.Length)
         ' Convert byte[] to Image
-        Dim img = System.Drawing.Image.FromStream(ms, True)
-        Return img
+        Return System.Drawing.Image.FromStream(ms, True)
     End Function
     Public Shared Function IsBmpImage(ByVal filename As String) As Boolean
         ' Only a .bmp file that exists and is not empty is read. Its first bytes are then compared
         ' with the format signature.
         If Not IsFilenameValidImage(filename, "bmp") Then Return False
         Using reader = New FileStream(filename, FileMode.Open, FileAccess.Read)
-            Dim exceptBytes = New Byte(1) {}
-            reader.Read(exceptBytes, 0, exceptBytes.Length)
-            If exceptBytes(0) = 66 AndAlso exceptBytes(1) = 77 Then Return True
+            Dim headerBytes = New Byte(1) {}
+            reader.Read(headerBytes, 0, headerBytes.Length)
+            If headerBytes(0) = 66 AndAlso headerBytes(1) = 77 Then Return True
         End Using
         Return False
     End Function
     Public Shared Function IsGifImage(ByVal filename As String) As Boolean
         If Not IsFilenameValidImage(filename, "gif") Then Return False
         Using reader = New FileStream(filename, FileMode.Open, FileAccess.Read)
-            Dim exceptBytes = New Byte(2) {}
-            reader.Read(exceptBytes, 0, exceptBytes.Length)
-            If exceptBytes(0) = 71 AndAlso exceptBytes(1) = 73 AndAlso exceptBytes(2) = 70 Then Return True
+            Dim headerBytes = New Byte(2) {}
+            reader.Read(headerBytes, 0, headerBytes.Length)
+            If headerBytes(0) = 71 AndAlso headerBytes(1) = 73 AndAlso headerBytes(2) = 70 Then Return True
         End Using
         Return False
     End Function
@@ -106,15 +104,15 @@ Public Class ImageHelper
         Using reader = New FileStream(filename, FileMode.Open, FileAccess.Read)
             ' Eleven bytes cover both header forms tested below. The Exif form is matched only on
             ' bytes 6 to 9.
-            Dim exceptBytes = New Byte(10) {}
-            reader.Read(exceptBytes, 0, exceptBytes.Length)
+            Dim headerBytes = New Byte(10) {}
+            reader.Read(headerBytes, 0, headerBytes.Length)
             ' ÿØÿà..JFIF.
-            If exceptBytes(0) = 255 AndAlso exceptBytes(1) = 216 AndAlso exceptBytes(2) = 255 AndAlso exceptBytes(3) = 224 AndAlso exceptBytes(6) = 74 AndAlso exceptBytes(7) = 70 AndAlso exceptBytes(8) = 73 AndAlso exceptBytes(9) = 70 AndAlso exceptBytes(10) = 0 Then
+            If headerBytes(0) = 255 AndAlso headerBytes(1) = 216 AndAlso headerBytes(2) = 255 AndAlso headerBytes(3) = 224 AndAlso headerBytes(6) = 74 AndAlso headerBytes(7) = 70 AndAlso headerBytes(8) = 73 AndAlso headerBytes(9) = 70 AndAlso headerBytes(10) = 0 Then
                 Return True
             End If
 
             ' ......Exif
-            If exceptBytes(6) = 69 AndAlso exceptBytes(7) = 120 AndAlso exceptBytes(8) = 105 AndAlso exceptBytes(9) = 102 Then
+            If headerBytes(6) = 69 AndAlso headerBytes(7) = 120 AndAlso headerBytes(8) = 105 AndAlso headerBytes(9) = 102 Then
                 Return True
             End If
         End Using
@@ -123,11 +121,11 @@ Public Class ImageHelper
     Public Shared Function IsPngImage(ByVal filename As String) As Boolean
         If Not IsFilenameValidImage(filename, "png") Then Return False
         Using reader = New FileStream(filename, FileMode.Open, FileAccess.Read)
-            Dim exceptBytes = New Byte(7) {}
-            reader.Read(exceptBytes, 0, exceptBytes.Length)
+            Dim headerBytes = New Byte(7) {}
+            reader.Read(headerBytes, 0, headerBytes.Length)
 
             ' .PNG....
-            If exceptBytes(0) = 137 AndAlso exceptBytes(1) = 80 AndAlso exceptBytes(2) = 78 AndAlso exceptBytes(3) = 71 AndAlso exceptBytes(4) = 13 AndAlso exceptBytes(5) = 10 AndAlso exceptBytes(6) = 26 AndAlso exceptBytes(7) = 10 Then
+            If headerBytes(0) = 137 AndAlso headerBytes(1) = 80 AndAlso headerBytes(2) = 78 AndAlso headerBytes(3) = 71 AndAlso headerBytes(4) = 13 AndAlso headerBytes(5) = 10 AndAlso headerBytes(6) = 26 AndAlso headerBytes(7) = 10 Then
                 Return True
             End If
         End Using
@@ -187,9 +185,9 @@ Public Class ImageHelper
         ' If upsizing not wanted and angle is not a multiple of 90 degrees,
         ' reduce the image size to just fit the rotated original.
         If (upsizeOk OrElse Not clipOk) Then
-            Dim trig = angleDegrees * 3.141592653589793 / 180.0
-            Dim cos = Math.Abs(Math.Cos(trig))
-            Dim sin = Math.Abs(Math.Sin(trig))
+            Dim radians = angleDegrees * Math.PI / 180.0
+            Dim cos = Math.Abs(Math.Cos(radians))
+            Dim sin = Math.Abs(Math.Sin(radians))
             ' Bounding box of the rotated image. Example: 100x50 at 30 degrees gives 100*0.866 +
             ' 50*0.5 = 111.6, stored as 112 wide, and 100*0.5 + 50*0.866 = 93.3, stored as 93
             ' high. Integer assignment rounds.

@@ -133,9 +133,9 @@ Namespace Messaging
             sb.AppendLine(String.Format("DEBUG MessageBus HashCode: {0}", GetHashCode()))
             sb.AppendLine(String.Format("Total Message Count: {0}", _subscribers.Count))
 
-            Dim s As Integer = _subscribers.Sum(Function(key) key.Value.Count)
+            Dim subscriberCount As Integer = _subscribers.Sum(Function(entry) entry.Value.Count)
 
-            sb.AppendLine(String.Format("Total Subscriber Count: {0}", s))
+            sb.AppendLine(String.Format("Total Subscriber Count: {0}", subscriberCount))
             For Each kvp In From x In _subscribers
                                 Order By x.Key.FullName
                 sb.AppendLine(kvp.Key.FullName & ", " & CStr(kvp.Value.Count))

@@ -89,9 +89,8 @@ Namespace MVVMFramework.Converters
             specialFolderDict.Add(Environment.GetFolderPath(Environment.SpecialFolder.Personal).ToUpper(), "My Documents")
             specialFolderDict.Add(Environment.GetFolderPath(Environment.SpecialFolder.Desktop).ToUpper(), "Desktop")
 
-            Dim pathUpper As String = CType(value, String)
             For Each kvp In specialFolderDict
-                If pathUpper.ToUpper() = kvp.Key Then
+                If pathString.ToUpper() = kvp.Key Then
                     Return TrueValue
                 End If
             Next
@@ -165,9 +164,8 @@ Namespace MVVMFramework.Converters
             specialFolderDict.Add(Environment.GetFolderPath(Environment.SpecialFolder.Personal).ToUpper(), "My Documents")
             specialFolderDict.Add(Environment.GetFolderPath(Environment.SpecialFolder.Desktop).ToUpper(), "Desktop")
 
-            Dim pathUpper As String = CType(value, String)
             For Each kvp In specialFolderDict
-                If pathUpper.ToUpper() = kvp.Key Then
+                If pathString.ToUpper() = kvp.Key Then
                     Return kvp.Value
                 End If
             Next
@@ -393,6 +391,7 @@ Namespace MVVMFramework.Converters
     ''' <summary>
     ''' AND is 0, so it is the operator used when XAML leaves BooleanOperator unset. Reordering the
     ''' members changes that default.
+    ''' NOR and NAND are the negations of OR and AND. AND and OR are bracketed as keywords.
     ''' </summary>
     Public Enum BooleanOperatorEnum
         [AND]

@@ -60,11 +60,11 @@ Public MustInherit Class BaseOnDemandLoadingNode(Of T)
 		' Selection is copied after the swap because the old node has left the tree.
 		newNode.IsSelected = wasSelected
 
-		Dim emlNode As IOnDemandLoadingNode = TryCast(currentNode, IOnDemandLoadingNode)
-		If emlNode IsNot Nothing Then
+		Dim onDemandNode As IOnDemandLoadingNode = TryCast(currentNode, IOnDemandLoadingNode)
+		If onDemandNode IsNot Nothing Then
 			' A pending expand-all request is passed to the replacement and cleared here.
-			If emlNode.IsExpandingAllChildren Then
-				emlNode.IsExpandingAllChildren = False
+			If onDemandNode.IsExpandingAllChildren Then
+				onDemandNode.IsExpandingAllChildren = False
 				newNode.ExpandAllChildren()
 			End If
 		End If

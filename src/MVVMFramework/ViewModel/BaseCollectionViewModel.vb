@@ -370,8 +370,8 @@ Namespace MVVMFramework.ViewModel
         Protected Overridable Sub Items_CollectionChanged(ByVal sender As Object, ByVal e As NotifyCollectionChangedEventArgs)
             If e.OldItems IsNot Nothing AndAlso e.Action <> NotifyCollectionChangedAction.Move Then
                 For Each item In e.OldItems
-                    Dim obj As T = item
-                    If TypeOf obj Is IDisposable Then DirectCast(obj, IDisposable).Dispose()
+                    Dim oldItem As T = item
+                    If TypeOf oldItem Is IDisposable Then DirectCast(oldItem, IDisposable).Dispose()
                 Next
             End If
 

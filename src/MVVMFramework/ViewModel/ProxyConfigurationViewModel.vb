@@ -122,9 +122,9 @@ Public Class ProxyConfigurationViewModel
                         ' This assumes the error response is an HTTP response, as it is for an
                         ' HttpWebRequest.
                         Dim sCode = "HttpStatusCode: " & CInt(CType(ex.Response, HttpWebResponse).StatusCode)
-                        Dim text As String = responseStreamReader.ReadToEnd()
+                        Dim responseBody As String = responseStreamReader.ReadToEnd()
                         Dim httpStatusCode As System.Net.HttpStatusCode = CType(ex.Response, HttpWebResponse).StatusCode
-                        CoreApplicationServices.MessageBoxDelegate.Invoke(String.Format("Network settings do not appear to be working. {0} ErrorMessage: {1} httpStatusCode: {2}{3}{4}", sCode, text, httpStatusCode, Environment.NewLine, ex), Me.DisplayName, IntPtr.Zero, Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
+                        CoreApplicationServices.MessageBoxDelegate.Invoke(String.Format("Network settings do not appear to be working. {0} ErrorMessage: {1} httpStatusCode: {2}{3}{4}", sCode, responseBody, httpStatusCode, Environment.NewLine, ex), Me.DisplayName, IntPtr.Zero, Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Error)
                     End Using
                 End Using
             Else
